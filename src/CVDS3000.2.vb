@@ -3,7 +3,6 @@ Imports System.Text.RegularExpressions
 Partial Public Class CVDS3000
     Implements IGasMeter
 
-    Public Const INPUT_SEPARATOR As String = vbNewLine
 
 
     'this is the communication port object (could be serial, modem or network)
@@ -52,7 +51,7 @@ Partial Public Class CVDS3000
             End If
             If objCommStream.IsRunning Then
                 DisplayStatus("Establishing session....")
-                If ModeAutomaticOperation <> AutoOperationModes.NONE Then
+                If ModeAutomaticOperation <> EnumAutoOperationModeConstants.Manual Then
                     frmMain.EnableTimeout()
                 End If
 
@@ -329,7 +328,7 @@ Partial Public Class CVDS3000
                                                 ' A session-end or access-denied reply ends the
                                                 ' loop, and any other reply just resets the
                                                 ' counters.
-                                                If Asc(strDevResp(0)) = AsciiCodes.ACK Then
+                                                If Asc(strDevResp(0)) = CHAR_ACK Then
                                                     StatusCommand = ""
                                                 ElseIf strDevResp.IndexOf(STR_SESSION_END) > -1 Then
                                                     ConnectionFailMessage = "Connection broken due to ended session."
@@ -371,8 +370,8 @@ Partial Public Class CVDS3000
                 Else
                     strErr = "Could not open " & strConnType.ToLower & " connection."
                 End If
-                If ModeAutomaticOperation <> AutoOperationModes.NONE Then
-                    AutoExecuteOperation(AutoOperationConstants.CONNECTION_ABORTED, strErr, "")
+                If ModeAutomaticOperation <> EnumAutoOperationModeConstants.Manual Then
+                    AutoExecuteOperation(AutoOperationConstants.CONNECTION_FAILED, strErr, "")
                 Else
                     ConnectionFailMessage = strErr
                 End If

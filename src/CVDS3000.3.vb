@@ -2,9 +2,6 @@ Imports System.Text.RegularExpressions
 Partial Public Class CVDS3000
     Implements IGasMeter
 
-    Private Const AlarmTypes_SendToRelay1On As Integer = 16
-    Private Const AlarmTypes_SendToRelay3On As Integer = 64
-    Private Const AlarmTypes_SendToRelay4On As Integer = 128
 
     ''' <summary>
     ''' Returns -1 with no device, 0 for UNKNOWN and 1 on success. It returns -3 if #003 cannot be
@@ -599,7 +596,7 @@ resturn:
         Dim intReadTimeoutSeconds As Single = MinimumTimeout
         Dim intWriteTimeoutSeconds As Single = MinimumTimeout
 
-        Dim ComEndOfTextSequence As String = Chr(CtlChar_EOT) & "|>"
+        Dim ComEndOfTextSequence As String = Chr(CHAR_EOT) & "|>"
         Dim iPassCount As Integer = 0
         Dim iErrCount As Integer = 0
         Dim sDataToAppend() As String = {}
@@ -647,7 +644,7 @@ resturn:
                     'do not exit yet; the remaining line still has to be processed
                 End If
 
-                Dim lineEndingIndex As Integer = strThisLineOfText.IndexOf(Chr(CtlChar_EOT))
+                Dim lineEndingIndex As Integer = strThisLineOfText.IndexOf(Chr(CHAR_EOT))
                 ' The four characters before EOT are the hex CRC16 and everything ahead of them is
                 ' data. A non-hex CRC throws inside the Try below and the packet counts as bad.
                 If lineEndingIndex >= 4 Then
@@ -729,7 +726,7 @@ resturn:
                     cI -= 1
                 End If
                 If cI < cu(0) Then cI = cu(0)
-                objCommStream.Send(Chr(CtlChar_NAK) & Chr(cI))
+                objCommStream.Send(Chr(CHAR_NAK) & Chr(cI))
                 iErrCount += 1
                 sI = 0
                 ' A rejected packet is resent, so the first-packet flag is raised again for
@@ -743,7 +740,7 @@ resturn:
                 ' third consecutive good packet. It is capped at cu(2) = 128.
                 If sI > 1 Then cI += 1
                 If cI > cu(2) Then cI = cu(2)
-                objCommStream.Send(Chr(CtlChar_ACK) & Chr(cI))
+                objCommStream.Send(Chr(CHAR_ACK) & Chr(cI))
                 iErrCount = 0
                 sI += 1
             End If
@@ -775,7 +772,7 @@ exitBeforeDownload:
         Dim intReadTimeoutSeconds As Single = MinimumTimeout
         Dim intWriteTimeoutSeconds As Single = MinimumTimeout
 
-        Dim ComEndOfTextSequence As String = Chr(CtlChar_EOT) & "|>"
+        Dim ComEndOfTextSequence As String = Chr(CHAR_EOT) & "|>"
         Dim boolGoodResponse As Boolean
         Dim boolCommandPromptReached As Boolean = False
 
@@ -794,7 +791,7 @@ exitBeforeDownload:
                 sTempData = Split(sDataCollection, vbCrLf)
                 '   Check for ending character (Eot)
                 l_StrReceived = Right(sDataCollection, 1)
-                If l_StrReceived = Chr(CtlChar_EOT) Then
+                If l_StrReceived = Chr(CHAR_EOT) Then
                     If sTempData.Length > 1 Then
                         strCheckHeader = sTempData(sTempData.Length - 2)
                         strRetData = sTempData(sTempData.Length - 1)
@@ -869,10 +866,10 @@ exitBeforeDownload:
             ' Send a response.
             If bRetVal = True Then
                 ' No data, Bad CRC - Send a NAK.
-                objCommStream.Send(Chr(CtlChar_NAK))
+                objCommStream.Send(Chr(CHAR_NAK))
             Else
                 ' Received data with a good CRC, send an ACK.
-                objCommStream.Send(Chr(CtlChar_ACK))
+                objCommStream.Send(Chr(CHAR_ACK))
             End If
 
         Loop

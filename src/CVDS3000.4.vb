@@ -5,12 +5,6 @@ Imports System.Math
 Partial Public Class CVDS3000
     Implements IGasMeter
 
-    Public Const INPUT_SEPARATOR As String = vbNewLine
-
-    Const AlarmTypes_SendToRelay1On As Integer = 16
-    Const AlarmTypes_SendToRelay2On As Integer = 32
-    Const AlarmTypes_SendToRelay3On As Integer = 64
-    Const AlarmTypes_SendToRelay4On As Integer = 128
 
     Public Function GetEventLog(ByRef rawData As String, dateSince As Date) As Integer
         Dim EventStr As String

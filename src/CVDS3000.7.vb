@@ -28,7 +28,6 @@ Partial Public Class CVDS3000
 
 #Region " Private Constants "
 
-    Private Const AlarmTypes_SendToRelay4On As Integer = 128            'Send To Relay 4 On
 
 #End Region
 

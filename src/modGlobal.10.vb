@@ -6,7 +6,6 @@ Partial Module modGlobal
     Public StdOut As ConsoleTraceListener
     Public StdErr As ConsoleTraceListener
 
-    Public Declare Function AttachConsole Lib "kernel32.dll" (dwProcessId As Integer) As Boolean
 
     ''' <summary>
     ''' All outputs are cleared first. An empty command returns with no error. Otherwise

@@ -14,12 +14,6 @@ Partial Module modGlobal
 
 #Region "Variables:Declarations"
 
-    ''' <summary>
-    ''' String variables start as Nothing, not "", until assigned; test with String.IsNullOrEmpty
-    ''' rather than = "" when the difference matters.
-    ''' </summary>
-    Public BreakFlags As String
-    Public CHR_1 As String
 
 #End Region ' Variables:Declarations
 
@@ -225,14 +219,8 @@ Partial Module modGlobal
     Public Const MAX_TIME_OFFSET_NO_DOWNLOAD As Double = 300 ' seconds, given to user as a warning prior to download / upload in case clock out of sync
 
     ' ------------------------------------------------------------------------------------------------------------------
-    Public Const CULTURE_NAME_EN_AU As String = "en-AU"
 
     ' ------------------------------------------------------------------------------------------------------------------
-    Public APP_MODE As APPMODES
-    ''' <summary>
-    ''' A variable, not a Const, so it can change at run time; it is False until assigned.
-    ''' </summary>
-    Public SUPPRESS_FIRMWARE_UPDATES As Boolean
 
     ' ------------------------------------------------------------------------------------------------------------------
 #If TARGET_KEY_MASTER Then
@@ -251,19 +239,10 @@ Partial Module modGlobal
     Public Const FILE_CONFIG As String = "config.dat"
 
     ' file extensions
-    Public Const EXT_DEVICE As String = ".dev"
-    ''' <summary>
-    ''' Contains two dots. Path.GetExtension on "x.prf.csv" returns only ".csv", so match the whole
-    ''' constant with EndsWith rather than comparing extensions. EXT_EVENTLOG has the same shape.
-    ''' </summary>
-    Public Const EXT_PROFILE As String = ".prf.csv"
-    Public Const EXT_EVENTLOG As String = ".log.csv"
-    Public Const EXT_ALARMS As String = ".alm"
     Public Const EXT_CALIBRATION_BIN As String = ".cal"
     Public Const EXT_CALIBRATION_INI As String = ".visit"
     Public Const EXT_TEMPLATE As String = ".txt"
     Public Const EXT_CUSTOMER As String = ".cus"
-    Public Const EXT_BACKUP As String = ".bak"
 
     ' file names
     Public Const FILE_CACHE_STATS As String = "CacheStats.dat"
@@ -321,8 +300,6 @@ Partial Module modGlobal
     Public Const ID_EVENT As Char = "E"c
 
     ' device type strings (management and code readability)
-    Public Const DESC_PROFILE As String = "profile data"
-    Public Const DESC_EVENT As String = "event log data"
 
     ' exit code constants (used for batch files)
     Public Const EXIT_CODE_SUCCESS As Integer = 0
@@ -345,7 +322,6 @@ Partial Module modGlobal
     Public Const RETURN_CODE_XMODEM_FAIL As Integer = -10
     Public Const RETURN_CODE_XMODEM_ABORTED As Integer = -30
     Public Const RETURN_CODE_FILE_NOT_FOUND As Integer = -408
-    Public Const RETURN_CODE_FILE_ACCESS_DENIED As Integer = -420
 
     ' Download return codes (moved from CVDS3000.vb)
     Public Const RETURN_CODE_DOWNLOAD_SUCCESS As Integer = +1
@@ -418,7 +394,6 @@ Partial Module modGlobal
     Public Const FN_COUNTRY As String = "COUNTRY"
     Public Const FN_DATE_INSTALLATION As String = "DATEINST"
 
-    Public Const FN_FIRST_DOWNLOAD_CONTEXT As String = "CTXDWN1"
     Public Const FN_URL_UPDATER As String = "UPDAUTO"
 
     ' initialisation....
@@ -433,24 +408,13 @@ Partial Module modGlobal
     Public Const FN_GPS_LATITUDE As String = "GPSLAT"
     Public Const FN_GPS_LONGITUDE As String = "GPSLNG"
     Public Const FN_TITLE As String = "TITLE"
-    ''' <summary>
-    ''' Holds two names joined by "|", the same character as CMD_DELIMITER, RSP_DELIMITER and
-    ''' BREAK_CHAR. Changing one of those characters without this value would put them out of step.
-    ''' FN_DEV_TYPE has the same form.
-    ''' </summary>
-    Public Const FN_SERIAL_NUMBER As String = "SN|SERIALNUM"
     Public Const FN_FIRMWARE_VERSION As String = "FIRMVER"
     Public Const FN_DATE_BATTERY As String = "DATEBAT"
     Public Const FN_DATE_FACTORY As String = "DATEFCTRY"
     Public Const FN_DATE_NOW As String = "DATENOW"
-    Public Const FN_MODEM_NUMBER As String = "MODEMNUM"
-    Public Const FN_MODEM_INIT_STRING As String = "MODEMINIT"
-    Public Const FN_ADDR_SLAVE As String = "ADDRSLV"
     Public Const FN_WIDTH As String = "WIDTH"
-    Public Const FN_KEY_DATES As String = "KEYDATES"
 
     ' field names for devices
-    Public Const FN_DEV_TYPE As String = "DEVTYPE|TYPE"
 
     ' field names for gensites and sites
     Public Const FN_PORT_EM_MODEM As String = "PORTEMMODEM"
@@ -467,15 +431,10 @@ Partial Module modGlobal
 
     ' field names in connectRS232
     Public Const FN_CONNECTION_CHANNEL As String = "CHANNEL"
-    Public Const FN_COM_PORT_SERIAL As String = "COMSER"
     Public Const FN_COM_PORT_ZIGBEE As String = "COMZIG"
-    Public Const FN_COM_PORT_MODEM As String = "COMMOD"
-    Public Const FN_PASSWORD As String = "PWD"
     Public Const FN_COM_CHANNEL As String = "COMCHN"
     Public Const FN_ZIG_CHANNEL As String = "ZIGCHN"
     Public Const FN_SELECT_DEVICE_AUTOMATICALLY As String = "SELDEVAUTO"
-    Public Const FN_NET_HOST As String = "NETHOST"
-    Public Const FN_NET_PORT As String = "NETPORT"
 
     ' field names in zigbee retry connection
     Public Const FN_ZIGBEE_PREV_CONNECT_DATE As String = "ZIGPREVCNCTDATE"
@@ -484,10 +443,6 @@ Partial Module modGlobal
 
 
     ' field names for report
-    Public Const FN_DATE_EVENT As String = "DATEEVENT"
-    Public Const FN_DATE_PROFILE As String = "DATEPROFILE"
-    Public Const FN_DAYS_EVENT As String = "DAYSE"
-    Public Const FN_DAYS_PROFILE As String = "DAYSP"
     Public Const FN_TEST As String = "TST"
     Public Const FN_AUTO_CLOSE As String = "AUTOCLOSE"
     Public Const FN_PATH_SOURCE As String = "PATHSRC"
@@ -504,7 +459,6 @@ Partial Module modGlobal
     Public Const FN_REPORT_ASSOCIATIONS_PROFILE_DATA As String = "ASSOCRPTPRF"
 
     ' new setting to handle axis name modification per template so statistical analysis and graphs are more relevant to the profile data in question
-    Public Const FN_PATH_TEMPLATE_PROFILE As String = "PATHTMPLTPROFILE"
     Public Const FN_PATH_TEMPLATE_EVENT As String = "PATHTMPLTEVENT"
 
     ' variables for the package exported for tests (legacy format)
@@ -526,9 +480,6 @@ Partial Module modGlobal
 
     Public Const FN_SPECIAL_CONFIG_STRING As String = "SPCFG"
 
-    Public Const FN_INTERVAL_BURST As String = "INTBRST"
-    Public Const FN_INTERVAL_SEND_BYTE As String = "INTBYTE"
-    Public Const FN_MAX_COUNT_BURST As String = "CNTBRST"
     Public Const FN_MODE_METER_READER As String = "METERREAD"
 
 
@@ -540,6 +491,10 @@ Partial Module modGlobal
     ' XML element (tag and value). 
     Public Const FILE_TITLE_TEMPLATE_PRO_FORMAT As String = "PRO format"
     Public Const FILE_TITLE_TEMPLATE_PRO_FORMAT_CH2 As String = "PRO format 909 CH2" ' for LPG display, when primary measurand is flow
+    Public Const FILE_TITLE_TEMPLATE_GASEXPLORER_FORMAT As String = "GasExplorer format"
+    Public Const FILE_TITLE_TEMPLATE_GMTALKDOS_FORMAT As String = "GMTalkDOS format"
+    Public Const FILE_TITLE_TEMPLATE_GMTALKWIN_FORMAT As String = "GMTalkWin format"
+    Public Const FILE_TITLE_TEMPLATE_GMTALKWIN_FORMAT_909CH2 As String = "GMTalkWin format 909 CH2"
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' timeout values
@@ -556,11 +511,6 @@ Partial Module modGlobal
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' baud rate setting management
-    Public CurrBaudRate As Integer
-    ''' <summary>
-    ''' Set at run time alongside CurrBaudRate; 0 until assigned.
-    ''' </summary>
-    Public MinimumTimeout As Single
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' constants for communication end points
@@ -577,7 +527,6 @@ Partial Module modGlobal
     ''' follows a line break does.
     ''' </summary>
     Public Const STR_RESPONSE_END As String = vbCrLf & STR_PROMPT ' not a prompt, but a flag to indicated the end of a response from a device
-    Public Const STR_NA As String = "N/A"
 
     ' - status report codes
     Public Const STR_SUCCESS As String = "SUCCESS:"
@@ -617,8 +566,6 @@ Partial Module modGlobal
     Public Const CHR_PLUS_MINUS As Char = "±"c ' ALT 0177
 
     ' - Automatic operations
-    Public Const STR_MODE_AUTO_COMMAND As String = "MODE_AUTO_CMD"
-    Public Const STR_MODE_AUTO_SCHEDULER As String = "MODE_AUTO_SCHEDULER"
 
     ' - initialisation
     Public Const STR_INITIALISING As String = "INITIALISING"
@@ -634,17 +581,13 @@ Partial Module modGlobal
     ' ------------------------------------------------------------------------------------------------------------------
     ' tree view keys
     Public Const KEY_NAV_CONNECT As String = "connect"
-    Public Const KEY_NAV_SITES As String = "sites"
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' combo box zigbee donglename to detect with still in progress (so the call to SerialPort.GetPortNames doesn't hang)
-    Public Const STR_DETECTING_ZIGBEE_DONGLES As String = "Detecting..."
 
     ' combo box zigbee dongle to detect when none has been detected
-    Public Const STR_ZIGBEE_DONGLES_NOT_DETECTED As String = "ZigBee not detected"
 
     ' combo box zigbee donglename to detect (once completed)
-    Public Const STR_DETECT_ZIGBEE_DONGLES As String = "- detect -"
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' tab control constants
@@ -705,7 +648,6 @@ Partial Module modGlobal
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' a special date used to indicate a date variable is initialised with an default invalidated date
-    Public Const DATE_BEFORE_TIME As Date = #1/1/2010#
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' regx pattern definitions for VDS.
@@ -754,29 +696,17 @@ Partial Module modGlobal
     ' String containing device name & model// has breaks "|" has to be split off the uses break chrs as the first char +
     ' the set of break chars is any char less than 32 (minus 32). Note: field 5 may be empty
     Public Const BREAK_CHAR As String = "|"
-    ''' <summary>
-    ''' Code page 1252 is single-byte, so each character is one byte and byte counts equal character
-    ''' counts.
-    ''' </summary>
-    Public Const ENCODING_CODE_PAGE As Integer = 1252
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' device types and names
     Public Const STR_DEVICE_TYPE_UNKNOWN As String = "?"
-    Public Const STR_DEVICE_TYPE_3000 As String = "3000"
-    Public Const STR_DEVICE_TYPE_846 As String = "846"
-    Public Const STR_DEVICE_TYPE_845 As String = "845"
-    Public Const STR_DEVICE_NAME_UNKNOWN As String = "<unknown>"
     Public Const STR_DEVICE_NAME_3000 As String = "VDS3000"
-    Public Const STR_DEVICE_NAME_846 As String = "IN-LINE 846"
-    Public Const STR_DEVICE_NAME_845 As String = "IN-LINE 845"
 
     ' time conversions
     Public Const SECONDS_PER_MINUTE As Double = 60
     Public Const SECONDS_PER_HOUR As Double = 3600
 
     ' device titles
-    Public Const TITLE_VDS_BETA As String = "BETA"
     Public Const TITLE_DEVICE_VDS3000 As String = "VDS3000"
     Public Const TITLE_DEVICE_GVDS_846 As String = "GVDS846"
     Public Const TITLE_DEVICE_GVDS_845 As String = "GVDS845"
@@ -821,76 +751,46 @@ Partial Module modGlobal
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' Application flag to tell if first time initialisation fails, and in fact show the application's home page
-    Public FlagConfigPageInitialised As String
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' command line flag configuration
-    Public boolCommandLineArgumentsProvided As Boolean
-    Public boolAttachToConsole As Boolean
-    Public IsAttachedToConsole As Boolean
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' interface colour text schemes
-    Public colorBackgroundSelectedItem As Color
-    Public colorDeviceFound As Color
 
-    ''' <summary>
-    ''' Nothing until assigned, like the other String globals.
-    ''' </summary>
-    Public SerialNumbersInSitesList As String
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' variables used for global type information
-    Public DeviceTypeRecords As CTextRecord
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' ascii encoding object used when writing or reading
-    Public AscEncoding As System.Text.Encoding
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' log console public object creation
-    Public LogConsole As CLogger
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' watchdog inactivity thread
-    Public thWatchdogInactivity As Threading.Thread ' used to monitor inactivity during a task (period not functioning at all)
-    Public GlobalStatusText As String
-    Public GlobalActivityOccurred As Boolean
 
     ' String.CMP call needs to be called separately as the VB IF statement evaluates all elements on IF STATEMENT instead of just the required
     ' until the command is invalidated
-    Public StrIfCondition As Boolean
 
     ' ------------------------------------------------------------------------------------------------------------------
-    Public BareBonesConnection As Boolean
 
     ' QaAlert digital supervision
-    Public FilenameTemplateOverride As String
 
     ' navigation tree property manager used as global to capture all events avoiding the shift focus from textboxes
-    Public NavTreePropertyManager As CNavigationTree
-    Public ControlToSelect As Control
 
 #Region "Variables---ProjectSpecific"
 
     ' ------------------------------------------------------------------------------------------------------------------
-    Public IS_DEV_MODE As Boolean
-    ''' <summary>
-    ''' Starts at 0 until assigned.
-    ''' </summary>
-    Public MAX_COM_PORTS As Integer
 
 #End Region ' Variables---ProjectSpecific
 
-    Public pathLastDownloadData As String
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' page identifiers
     Public Const PID_CONNECT As String = "CONNECT"
-    Public Const PID_DEVICE_INFO As String = "DEVICEINFO"
     Public Const PID_DOWNLOAD As String = "DOWNLOAD"
-    Public Const PID_ALARMS As String = "ALARMS"
-    Public Const PID_CALIBRATION As String = "CALIBRATEFULL"
     Public Const PID_CONFIGURATION As String = "CONFIG"
     Public Const PID_ALARMSTATUS As String = "ALARMSTATUS"
     Public Const PID_CONFIGGASEXPLORER As String = "CONFIGGASEXPLORER"
@@ -905,158 +805,51 @@ Partial Module modGlobal
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' paths
-    Public PathSites As String
-    ''' <summary>
-    ''' Each path is Nothing until assigned; combining or opening one before then throws.
-    ''' </summary>
-    Public PathBatchFiles As String
-    Public PathSettings As String
-    Public PathScheduleGroups As String
-    Public PathScheduleDevices As String
-    Public PathSchedulerFailedTasks As String
-    Public PathDeviceTypes As String
-    Public PathTemplates As String
-    Public PathLogs As String
-    Public PathDebug As String
-    Public PathTemp As String
-    Public PathSafeSave As String
-    Public PathRecentDownloads As String
-    Public PathAutoTime As String
-    Public PathAutoConfig As String
-    Public PathAbortRequest As String
-    Public PathSecurity1 As String
-    Public PathSecurity2 As String
-    Public PathCalRefInstruments As String
-    Public PathTestCRC As String
-    Public PathFolderEXE As String
     Public PathDefaultTemplate As String
-    Public PathTemplatesSource As String
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' settings records
-    Public SettingsTextRecords As CTextRecord
     Public SettingsConnectTextRecord As CTextRecord
-    Public SettingsSchedulerTextRecord As CTextRecord
     Public SettingsTestsTextRecord As CTextRecord
     Public SettingsReportsRecord As CTextRecord
     Public SettingsDebugRecord As CTextRecord
     Public SettingsUpdaterRecord As CTextRecord
-    Public SettingsModesTextRecord As CTextRecord
-    Public SettingsUserPrefs As CTextRecord
 
-    Public TreeSitesEnabledState As Boolean
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' device objects
-    Public GasMeterDeviceType As EnumGasMeterDeviceTypeConstants
-    ''' <summary>
-    ''' Nothing when no device object has been created.
-    ''' </summary>
-    Public GasMeter As IGasMeter
-    Public gComStream As CComStream
-    Public VDSDevice As CVDS3000
     Public Calibration As CCalibration
-    Public NavMapCtrls As ClassNavMapPageData
-    Public CurrentPageID As String
-    Public SuppressNavNodeSyncToPage As Boolean
-    Public IsRunningOkPrev As Boolean
-    Public IsGasMeterEnabled As Boolean
-    Public ConnectionFailMessage As String
-    Public CalibFilePath As String
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' file dialogs
-    Friend WithEvents DialogOpenFile As OpenFileDialog
-    Friend WithEvents DialogSaveFile As SaveFileDialog
-    Public boolDialogOKPressed As Boolean
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' status messages
-    Public gStatusMsg As String
-    Public gStatusMsgDisplayed As String
-    Public BreakCandidateChar As String
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' configuration export
-    Public export_config_blacklist() As String
     Public export_config_mode As Boolean
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' automatic operations
-    Public ModeAutomaticOperation As EnumAutoOperationModeConstants
-    Public AutomaticOperationsSchedule() As StructAutoOperationData
-    Public AutomaticOperationRunning As Boolean
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' console output
-    Public StdOut As ConsoleTraceListener
-    Public StdErr As ConsoleTraceListener
-    Public CommandLineText As String
-    Public RequestAutoElevate As Boolean
-    Public AutoElevateAttempted As Boolean
-    Public AppFileInfo As IO.FileInfo
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' communication debug logs
-    Public DebugLogComWrite As String
-    Public DebugLogComRead As String
-    Public DebugLogComReadWrite As String
-    Public SuppressTimeouts As Boolean
-    Public ZigBee_PrevConnectedRegisteredClient As String
-    Public ConnectedDeviceIdentified As Boolean
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' state flags
-    Public boolLoadingConnectionData As Boolean
-    Public boolConnectionCancelled As Boolean
-    Public boolSaveSettings As Boolean
-    Public boolSaveDeviceTypes As Boolean
-    Public boolSaveDeviceSiteData As Boolean
-    Public boolCancelRequested As Boolean
-    Public boolRequestRefreshScheduler As Boolean
-    Public boolRequestRefreshAccessState As Boolean
-    Public boolNotifySiteInfoNotExistOnDevice As Boolean
 
-    ''' <summary>
-    ''' Nothing until a Stack is created; Push on it throws before then.
-    ''' </summary>
-    Public StackDebug As Stack(Of Object)
-    Public TextDebug As String
-    Public ProposedDeviceTimeOffset As Long
-    Public AutoOperationControlVariables As StructAutoOperationControlVariables
-    Public CommStreamModemShared As CComStream
-    Public ConnectingToDevice As Boolean
-    Public DisconnectingFromDevice As Boolean
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' watchdog and not responding dialog
-    Public TicksWatchDogLastActivity As Long
-    Public SuppressNotRespondingDialog As Boolean
-    Public thNotRespondingDialog As Threading.Thread
-    Public boolRequestShowNotRespondingDialog As Boolean
-    Public boolAbortConnection As Boolean
-    ''' <summary>
-    ''' A Date field starts at Date.MinValue (1 January 0001) until assigned, which is earlier than
-    ''' DATE_BEFORE_TIME.
-    ''' </summary>
-    Public timeoutRunActionQueue As Date
-    Public globalTimeoutUnresponsive As CTimeoutUnresponsive
-    Public timeoutAbortConnection As Single
-    Public timeoutNotResponding As Single
-    Public ticksDeviceResponse As Long
 
-    ''' <summary>
-    ''' A run-time array despite the constant-style name, and distinct from the Boolean
-    ''' SUPPRESS_FIRMWARE_UPDATES.
-    ''' </summary>
-    Public STR_SUPPRESS_FIRMWARE_UPDATES() As String
-    Public LastDeviceTimeSyncMessage As String
-    Public AuthenticatedFeatures As StructAuthenticatedFeatures
 
     ' ------------------------------------------------------------------------------------------------------------------
     ' profiler
     Public globalProfiler As CProfiler
-    Public DidMoreThanJustDownloadProfileData As Boolean
     ''' <summary>
     ''' Integer fields start at 0, so every PROFID_* holds the same id until assigned.
     ''' </summary>
@@ -1075,8 +868,6 @@ Partial Module modGlobal
     Public PROFID_ZIGBEE_SEND_3 As Integer
     Public PROFID_ZIGBEE_RESPONSE_3 As Integer
 
-    Public ZigbeePortDetector As modAutoDetect.ClassZigbeePortDetector
-    Public DeviceFileNodeManager As clsDeviceFilesNodeManager
 
 #End Region ' Variables:Declarations
 
