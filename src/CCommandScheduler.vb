@@ -312,7 +312,7 @@ Public Class CCommandScheduler
     ''' </summary>
     Private Sub NotifySchedulerError(Message As String)
         OutputConsoleMessage(Message, True, True)
-        If ModeAutomaticOperation = MODE_AUTO.MODE_MANUAL Then
+        If ModeAutomaticOperation = EnumAutoOperationModeConstants.Manual Then
             If CounterError = 0 Then
                 'Notify first instance of error
                 AppMsgBox(Message, vbCritical Or vbOKOnly, "")

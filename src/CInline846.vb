@@ -894,7 +894,7 @@ Public Class CInline846
 
                 'If going to populate the record, add the defined fields:
                 If PopulateRecord Then
-                    objDisplayRecord = CTextRecord.Insert(objDetailRecord, CTextRecord.EnumInsertionTypes.InsertAsChildOf, New CTextRecord(True, True))
+                    objDisplayRecord = CTextRecord.Insert(objDetailRecord, CTextRecord.EnumInsertionTypes.itLast, New CTextRecord(True, True))
                     objDisplayRecord.SetValues(New String(,) {{"NAME", strName}, {"VAL", CStr(objValueAsString)}, {"UNIT", strOptionalUnitText}})
                 End If
             End If
@@ -2389,7 +2389,7 @@ Public Class CInline846
     ''' are 2 and 2 and the zeroing bytes are 251 (FB) and 2. Summing 02 FB 02 gives 2, 253, 0
     ''' for the first sum and 2, 0, 0 for the second.
     ''' </summary>
-    Private Sub CalculateChecksum(ByVal Data() As Byte, ByVal StartIndex As Integer, ByVal EndIndex As Integer, Optional ByRef ReturnedChkSum1 As Byte = 0, Optional ByRef ReturnedChkSum2 As Byte = 0, Optional ByRef ReturnedChkSumZeroer1 As Byte = 0, Optional ByRef ReturnedChkSumZeroer2 As Byte = 0)
+    Friend Shared Sub CalculateChecksum(ByVal Data() As Byte, ByVal StartIndex As Integer, ByVal EndIndex As Integer, Optional ByRef ReturnedChkSum1 As Byte = 0, Optional ByRef ReturnedChkSum2 As Byte = 0, Optional ByRef ReturnedChkSumZeroer1 As Byte = 0, Optional ByRef ReturnedChkSumZeroer2 As Byte = 0)
         '============================================================
         'Calculates the Checksum values and the byte values that would
         'need to be appended to bring the Checksum to zero
@@ -3451,7 +3451,13 @@ Bail:
         GlobalData.DownloadCancelRequested = True
     End Sub
 
-    Public ReadOnly Property IsConnected() As Boolean
+    Public ReadOnly Property IsConnected() As Boolean Implements IGasMeter.IsConnected
+        Get
+            Return GlobalData.IsConnected
+        End Get
+    End Property
+
+    Public ReadOnly Property IsEnabled() As Boolean Implements IGasMeter.IsEnabled
         Get
             Return GlobalData.IsConnected
         End Get
@@ -3494,13 +3500,13 @@ Bail:
         End Get
     End Property
 
-    Public ReadOnly Property SerialNumber() As String
+    Public ReadOnly Property SerialNumber() As String Implements IGasMeter.SerialNumber
         Get
             Return GlobalData.SerialNumber
         End Get
     End Property
 
-    Public ReadOnly Property ID() As String
+    Public ReadOnly Property ID() As String Implements IGasMeter.ID
         Get
             Return GlobalData.ID
         End Get
@@ -3553,7 +3559,7 @@ Bail:
         End Get
     End Property
 
-    Friend ReadOnly Property DeviceType() As modGlobal.EnumGasMeterDeviceTypeConstants
+    Friend ReadOnly Property DeviceType() As modGlobal.EnumGasMeterDeviceTypeConstants Implements IGasMeter.DeviceType
         Get
             Return modGlobal.EnumGasMeterDeviceTypeConstants.Inline846
         End Get

@@ -1062,7 +1062,7 @@ Abort:  'Loop ends here
         End Get
     End Property
 
-    Public ReadOnly Property IsConnected() As Boolean
+    Public ReadOnly Property IsConnected() As Boolean Implements IGasMeter.IsConnected
         Get
             Return boolIsConnected
         End Get

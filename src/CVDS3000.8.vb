@@ -152,7 +152,7 @@ Partial Public Class CVDS3000
     ''' <summary>
     ''' Returns whether the device has been enabled for use
     ''' </summary>
-    ReadOnly Property IsEnabled() As Boolean
+    ReadOnly Property IsEnabled() As Boolean Implements IGasMeter.IsEnabled
         Get
             Return boolIsEnabled
         End Get
@@ -673,7 +673,7 @@ Partial Public Class CVDS3000
         End Get
     End Property
 
-    Public ReadOnly Property SerialNumber() As String
+    Public ReadOnly Property SerialNumber() As String Implements IGasMeter.SerialNumber
         Get
             ' In Visual Basic, comparing a String with "= Nothing" is also true for "", so both
             ' null and empty give "".
@@ -714,9 +714,15 @@ Partial Public Class CVDS3000
 
     End Function
 
-    Friend ReadOnly Property DeviceType() As EnumGasMeterDeviceTypeConstants
+    Friend ReadOnly Property DeviceType() As EnumGasMeterDeviceTypeConstants Implements IGasMeter.DeviceType
         Get
             Return EnumGasMeterDeviceTypeConstants.VDS3000
+        End Get
+    End Property
+
+    Public ReadOnly Property ID() As String Implements IGasMeter.ID
+        Get
+            Return SerialNumber
         End Get
     End Property
 

@@ -367,7 +367,7 @@ Partial Public Class CVDS3000
         For i As Integer = 0 To 20
             LatencyProfiler.MarkStartCycle()
             LatencyProfiler.MarkTime(Send_Start, "", -1)
-            Me.objCommStream.Send("" & ENQ)
+            Me.objCommStream.Send("" & Chr(CHAR_ENQ))
             Debug.Print("++++ End of send")
             LatencyProfiler.MarkTime(Send_ENQ, "Send ENQ", -1)
             ' The stopwatch is restarted after Send returns, so the printed time covers only the
@@ -376,7 +376,7 @@ Partial Public Class CVDS3000
             watch.Start()
             ' Waits up to the given timeout for ACK. An empty result means no ACK arrived, and the
             ' time is printed either way.
-            rtn = Me.objCommStream.Receive(True, "" & ACK, 1.0F, 0.0F, False)
+            rtn = Me.objCommStream.Receive(True, "" & Chr(CHAR_ACK), 1.0F, 0.0F, False)
             Debug.Print(String.Format(">>>> Receive time ACK: {0} ms", watch.ElapsedMilliseconds))
             Debug.Print("++++ End of Receive")
             LatencyProfiler.MarkTime(Get_ACK, "Get ACK", -1)

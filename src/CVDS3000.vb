@@ -280,7 +280,7 @@ Partial Public Class CVDS3000
         ' less allows a single attempt.
         Do While Not CommStream Is Nothing And Not boolTerminatorRecognized
 
-            objCommStream.Send("" & Chr(VDSControlChars.ESC))
+            objCommStream.Send("" & Chr(CHAR_ESC))
             ' Waits for the ">" prompt after a line break; an empty reply leaves the terminator
             ' unrecognized.
             strReply = objCommStream.Receive(True, vbCrLf & ">", 5, 0, False)

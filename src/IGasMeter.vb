@@ -79,4 +79,11 @@ Interface IGasMeter
 
   'Verification
   Function CheckSerialNumber(Optional ByRef errorMessage As String = "") As Boolean
+
+  'Identity and state
+  ReadOnly Property DeviceType() As EnumGasMeterDeviceTypeConstants
+  ReadOnly Property SerialNumber() As String
+  ReadOnly Property ID() As String
+  ReadOnly Property IsEnabled() As Boolean
+  ReadOnly Property IsConnected() As Boolean
 End Interface

@@ -1,6 +1,5 @@
 Imports System.IO.Ports
 Imports System.Runtime.InteropServices
-Imports Squirrel
 Imports System.Deployment.Application
 
 ''' <summary>

@@ -1,5 +1,4 @@
 Imports System.Runtime.InteropServices
-Imports VALRETEC.frmTerminal
 Partial Public Class frmAdvanced
     Inherits System.Windows.Forms.Form
 

@@ -149,7 +149,7 @@ Partial Public Class frmAdvanced
                     GetProfileIntervalCombinationData846(sid)
 
                 Case 5 'Inline nova power
-                    Call GetProfileIntervalCombinationDataNovaPower(sid)
+                    Call GetProfileIntervalCombinationDataLorsaDex(sid)
                 Case 6 'PRO
                     Call GetProfileIntervalCombinationDataPRO(sid)
                 Case Else

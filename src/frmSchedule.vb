@@ -322,8 +322,8 @@ Public Class frmSchedule
         Dim strID As String, strName As String
 
         strID = ReturnUniqueScheduleGroupID()
-        AddNewScheduleGroup = Insert(trScheduleGroups, EnumInsertionTypes.eitAppend)
-        AddNewScheduleGroup.SetOmitFields()
+        AddNewScheduleGroup = Insert(trScheduleGroups, EnumInsertionTypes.itLast)
+        AddNewScheduleGroup.SetOmitFields(True, True)
         ' When there were no groups, the new record becomes the head of the list.
         If trScheduleGroups Is Nothing Then trScheduleGroups = AddNewScheduleGroup.FirstRecord
         ' For example, ID 3 gives the name "ScheduleGroup3".
@@ -1056,7 +1056,7 @@ Public Class frmSchedule
     Private Sub miDefaultPassword_Click(sender As System.Object, e As System.EventArgs)
         Dim strNewPassword As String = ""
 
-        If frmPassword.GetPassword(strNewPassword, , ReturnSchedulerDefaultPassword, True) Then SettingsSchedulerTextRecord.SetValue("PWD", strNewPassword)
+        If frmGetInput.GetInputText(strNewPassword, ReturnSchedulerDefaultPassword, , , True) Then SettingsSchedulerTextRecord.SetValue("PWD", strNewPassword)
     End Sub
 
     Private Sub miMaxConnectionRetries_Click(sender As System.Object, e As System.EventArgs)

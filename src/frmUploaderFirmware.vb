@@ -77,6 +77,7 @@ EndSub:
         If Not IsRunningOk() Then Return
 
         VDSDevice.ProgressXModem = 0
+        CurrentFirmware_Version = Val(VDSDevice.Device.FirmwareVersion)
         lblNewVersion.Text = "v" & Format(NewFirmware_Version, "0.000")
         lblOldVersion.Text = "v" & Format(CurrentFirmware_Version, "0.000")
         lblSerialNo.Text = VDSDevice.Device.SerialNo

@@ -677,7 +677,7 @@ Partial Module modGlobal
     ''' <summary>
     ''' Only each control's own Enabled is checked, and an empty array gives True.
     ''' </summary>
-    Public Function ControlsEnabled(Controls() As Control) As Boolean
+    Public Function ControlsEnabled(ParamArray Controls() As Control) As Boolean
         Dim Control As Control
 
         For Each Control In Controls

@@ -2,7 +2,6 @@ Option Strict On
 Option Explicit On
 
 Imports System.IO
-Imports Squirrel
 Imports System.Deployment.Application
 Partial Module modGlobal
 
@@ -242,6 +241,34 @@ Partial Module modGlobal
             Return True
         End If
         Return OpenTextEditor(Path)
+    End Function
+
+    ''' <summary>
+    ''' Starts the given application through the shell with the given arguments, which are put in
+    ''' quotes when QuoteArguments is set (for a path holding spaces).
+    ''' </summary>
+    ''' <returns>True iff the application was started</returns>
+    Public Function RunApplication(ByVal ApplicationName As String, ByVal Arguments As String, Optional ByVal QuoteArguments As Boolean = False) As Boolean
+        Dim ShellProcess As Process = Nothing
+        If QuoteArguments Then Arguments = """" & Arguments & """"
+        Return StartShellProcess(ApplicationName, Arguments, ShellProcess)
+    End Function
+
+    ''' <summary>
+    ''' Starts the given file or program through the shell. The started process is returned in
+    ''' ShellProcess and raises Exited when it ends.
+    ''' </summary>
+    ''' <returns>True iff a process was started; False on any error</returns>
+    Public Function StartShellProcess(ByVal FileName As String, ByVal Arguments As String, ByRef ShellProcess As Process) As Boolean
+        Try
+            ShellProcess = New Process()
+            ShellProcess.StartInfo = New ProcessStartInfo(FileName, Arguments)
+            ShellProcess.StartInfo.UseShellExecute = True
+            ShellProcess.EnableRaisingEvents = True
+            Return ShellProcess.Start()
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
     ''' <summary>
@@ -498,19 +525,19 @@ Partial Module modGlobal
 
 
         'add the default record if none exist
-        NewRecord = CTextRecord.Insert(DeviceTypeRecords, CTextRecord.EnumInsertionTypes.Last, New CTextRecord(True, True))
+        NewRecord = CTextRecord.Insert(DeviceTypeRecords, CTextRecord.EnumInsertionTypes.itLast, New CTextRecord(True, True))
         NewRecord.SetValues(New String(,) {{"ID", 0.ToString}, {"CODE", "?"}, {"NAME", STR_DEVICE_NAME_UNKNOWN}})
 
         ' The records are kept in insertion order: unknown (ID 0), then 845 (ID 3) and 846 (ID 2)
         ' only when 84X support is authenticated, then 3000 (ID 1).
         If AuthenticatedFeatures.Support84X Then
             'set the device records to the two default records
-            NewRecord = CTextRecord.Insert(DeviceTypeRecords, CTextRecord.EnumInsertionTypes.Last, New CTextRecord(True, True))
+            NewRecord = CTextRecord.Insert(DeviceTypeRecords, CTextRecord.EnumInsertionTypes.itLast, New CTextRecord(True, True))
             NewRecord.SetValues(New String(,) {{"ID", 3.ToString}, {"CODE", STR_DEVICE_TYPE_845}, {"NAME", STR_DEVICE_NAME_845}})
-            NewRecord = CTextRecord.Insert(DeviceTypeRecords, CTextRecord.EnumInsertionTypes.Last, New CTextRecord(True, True))
+            NewRecord = CTextRecord.Insert(DeviceTypeRecords, CTextRecord.EnumInsertionTypes.itLast, New CTextRecord(True, True))
             NewRecord.SetValues(New String(,) {{"ID", 2.ToString}, {"CODE", STR_DEVICE_TYPE_846}, {"NAME", STR_DEVICE_NAME_846}})
         End If
-        NewRecord = CTextRecord.Insert(DeviceTypeRecords, CTextRecord.EnumInsertionTypes.Last, New CTextRecord(True, True))
+        NewRecord = CTextRecord.Insert(DeviceTypeRecords, CTextRecord.EnumInsertionTypes.itLast, New CTextRecord(True, True))
         NewRecord.SetValues(New String(,) {{"ID", 1.ToString}, {"CODE", STR_DEVICE_TYPE_3000}, {"NAME", "VDS3000"}})
         'match each device type record with its loaded record
         RecordLoad = DeviceTypeRecords

@@ -3,7 +3,6 @@ Imports System.Text.RegularExpressions
 Imports System.Globalization
 Imports VALRETEC.modGlobal
 Imports VALRETEC.modReport
-Imports Squirrel
 
 Partial Module modGlobal
     ''' <summary>
@@ -36,7 +35,7 @@ Partial Module modGlobal
             RteText = "0"
             If SecondsRemaining > 0 Then
                 'Return a formatted time remaining
-                Duration = (Now.Ticks - DateStart) / TEN_MILLION
+                Duration = (Now.Ticks - DateStart) / TimeSpan.TicksPerSecond
                 Remainder = SecondsRemaining - Duration
                 If Remainder > 0 Then _
                     RteText = Format(Remainder, RteFormat)
@@ -152,7 +151,7 @@ Partial Module modGlobal
         arr(1) = FILE_TITLE_TEMPLATE_GMTALKDOS_FORMAT
         arr(2) = FILE_TITLE_TEMPLATE_GMTALKWIN_FORMAT_909CH2
         arr(3) = FILE_TITLE_TEMPLATE_GMTALKWIN_FORMAT
-        arr(4) = FILE_TITLE_TEMPLATE_PRO_FORMAT_909CH2
+        arr(4) = FILE_TITLE_TEMPLATE_PRO_FORMAT_CH2
         arr(5) = FILE_TITLE_TEMPLATE_PRO_FORMAT
 
         ReturnTemplatePaths = arr
@@ -484,7 +483,7 @@ Partial Module modGlobal
                     'If we're not in the process of closing down from a previous request, or within a dialog (which will have a timeout of their own) then..
                     If PreviousRequestInactivityDisconnectTime = Nothing Then
                         'Duration of inactivity
-                        Duration = (Now.Ticks - TicksWatchDogLastActivity) / TEN_MILLION
+                        Duration = (Now.Ticks - TicksWatchDogLastActivity) / TimeSpan.TicksPerSecond
                         ' Recomputed on every pass so changes to MinimumTimeout take effect. The
                         ' limit is never below 120 s; for example, MinimumTimeout = 50 gives 150
                         ' s.
@@ -496,7 +495,7 @@ Partial Module modGlobal
                         If Duration > TimeoutPeriod Then
                             'WatchDog reached timeout. Auto disconnect device
                             boolAbortConnection = True
-                            Call AutoExecuteOperation(AutoOperationConstants.Disconnect, Format(Duration, "0"), "")
+                            Call AutoExecuteOperation(AutoOperationConstants.CONNECTION_ABORTED_BY_WATCHDOG, Format(Duration, "0"), "")
                             PreviousRequestInactivityDisconnectTime = Now
                             Exit Do
                         End If

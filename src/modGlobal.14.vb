@@ -398,7 +398,7 @@ Public Sub PaintZigBeeLinkQuality(Optional ByVal Value As Double = -1, Optional 
     intHeight = PictureBox.ClientSize.Height - 1
     picPictureBox = PictureBox
   ElseIf picPictureBox Is Nothing Then
-    If IS_RUNNING_IN_DEBUG_ENVIRONMENT Then Exit Sub
+    If Debugger.IsAttached Then Exit Sub
   End If
   '
   If GraphicObj IsNot Nothing Then

@@ -12,6 +12,8 @@ Partial Module modGlobal
     Public BreakFlags As String = "", CHR_1 As String = ChrW(1)
     Public APP_MODE As APPMODES = APPMODES.RELEASED
     Public SUPPRESS_FIRMWARE_UPDATES As Boolean = False
+    Public NewFirmwareData As Byte()
+    Public NewFirmware_Version As Double, CurrentFirmware_Version As Double
 
     Public Const EXT_DEVICE As String = ".dev"
     Public CurrBaudRate As Integer = 38400
@@ -123,7 +125,7 @@ Partial Module modGlobal
     Public STR_SUPPRESS_FIRMWARE_UPDATES() As String = {""}
 
     Public LastDeviceTimeSyncMessage As String = ""
-    Public AuthenticatedFeatures As New StructAuthenticatedFeatures(FeatureSet.None)
+    Public AuthenticatedFeatures As New StructAuthenticatedFeatures(0)
     Public DidMoreThanJustDownloadProfileData As Boolean = False
     Public ZigbeePortDetector As New ClassZigbeePortDetector
     Public DeviceFileNodeManager As clsDeviceFilesNodeManager
@@ -150,7 +152,7 @@ Partial Module modGlobal
                     ' In automatic operation the abort also queues a disconnect for the scheduler,
                     ' not just a raised flag.
                     If (Not ModeAutomaticOperation = EnumAutoOperationModeConstants.Manual) Then
-                        AutoExecuteOperation(AutoOperationConstants.cmdDisconnect, "???", "")
+                        AutoExecuteOperation(AutoOperationConstants.CONNECTION_DISCONNECT, "???", "")
                     End If
                 End If
                 lastCheck = timeNow

@@ -94,7 +94,7 @@ Partial Module modGlobal
                         CleanDirPath(strCurPath)
                         blnMovedSiteFolder = True
                     Catch ex As Exception
-                        strErrMsg = ex.Message.Trim({vbCr, vbLf})
+                        strErrMsg = ex.Message.Trim(vbCr, vbLf)
                         blnFailedToMovePath = True
                     End Try
                 Else
@@ -157,7 +157,7 @@ Partial Module modGlobal
                 Directory.CreateDirectory(Path)
                 PathCreated = True
             Catch ex As Exception
-                AppMsgBox("Error creating the following directory:" & vbCrLf & Path & vbCrLf & ex.Message.Trim({vbCr, vbLf}), MsgBoxStyle.Critical, "")
+                AppMsgBox("Error creating the following directory:" & vbCrLf & Path & vbCrLf & ex.Message.Trim(vbCr, vbLf), MsgBoxStyle.Critical, "")
                 If ClearPathOnError Then
                     Path = ""
                 End If

@@ -515,11 +515,11 @@ SkipCommStuff:
         ' Any nonzero mode counts as automatic in this test.
         If ModeAutomaticOperation Then
           If boolConnectionCancelled Then
-            AutoExecuteOperation(AutoOperationConstants.AOCDiscontinue, "", "")
+            AutoExecuteOperation(AutoOperationConstants.CONNECTION_CANCELLED, "", "")
           Else
             ' CR is dropped and LF becomes a space, so "Failed to connect via modem:" & vbCrLf &
             ' "X" reads "Failed to connect via modem: X".
-            AutoExecuteOperation(AutoOperationConstants.AOCMessageDialog, errorMessage845.Replace(vbCr, "").Replace(vbLf, " "), "")
+            AutoExecuteOperation(AutoOperationConstants.CONNECTION_FAILED, errorMessage845.Replace(vbCr, "").Replace(vbLf, " "), "")
           End If
         Else
           If Not errorMessage845.StartsWith(vbCr) Then
@@ -743,7 +743,7 @@ Disconnect:
 
     intPage = frmMain.tabDevice.SelectedIndex
     ' Relies on Pages being in the same order as the tabs.
-    Return NavMapCtrls.Pages.Item(intPage).Key
+    Return NavMapCtrls.Pages(intPage).Key
   End Function
 
   Public Function IsPageActive(ByVal PageID As String) As Boolean

@@ -647,8 +647,8 @@ Partial Module modGlobal
                                 With frmMain
                                     .lbDevUncorrected.Text = FormatVolume(lData.Uncorrected, VDSDevice.VolumeUnit, Nothing)
                                     .lbDevCorrected.Text = FormatVolume(lData.Corrected, VDSDevice.VolumeUnit, Nothing)
-                                    .lbDevPressure.Text = FormatPressure(lData.Pressure, VDSDevice(False), "", Nothing) & measCharPressureFixed
-                                    .lbDevPressureAux.Text = FormatPressure(lData.AuxPressure, VDSDevice(True), "", Nothing) & measCharAuxPressureFixed
+                                    .lbDevPressure.Text = FormatPressure(lData.Pressure, VDSDevice.PressureUnitGas(False), "", Nothing) & measCharPressureFixed
+                                    .lbDevPressureAux.Text = FormatPressure(lData.AuxPressure, VDSDevice.PressureUnitGas(True), "", Nothing) & measCharAuxPressureFixed
                                     .lbDevTemperature.Text = FormatTemperature(lData.Temperature, VDSDevice.TemperatureUnit, "", Nothing) & measCharTemperatureFixed
                                     .lbCaseTemperature.Text = FormatTemperature(lData.CaseTemperature, VDSDevice.TemperatureUnit, "", Nothing) & measCharCaseTemperatureFixed
                                     .lbDevPCF.Text = Format(lData.CF, "0.0000") & fixedFactorStr

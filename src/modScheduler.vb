@@ -689,7 +689,7 @@ Module modScheduler
                     For Each ScheduledDeviceTextRecord In ScheduledDeviceTextRecords
                         ' Each picked date adds one task per device in the group, after any
                         ' re-attempt records.
-                        ReturnTextRecord = CTextRecord.Insert(previousReturnedTask, CTextRecord.EnumInsertionTypes.citAddInside, Nothing).SetOmitFields(True, True)
+                        ReturnTextRecord = CTextRecord.Insert(previousReturnedTask, CTextRecord.EnumInsertionTypes.itLast, Nothing).SetOmitFields(True, True)
                         ReturnTextRecord.CopyValues(ScheduledDeviceTextRecord, {"SN|SERIALNUM", ModScheduler.FN_SCHEDULE_PROFILE, ModScheduler.FN_SCHEDULE_EVENT})
                         ReturnTextRecord.SetValue(ModScheduler.FN_DATE_TIME, Format(ItemDate, ModScheduler.FORMAT_DATE_TIME), "")
                         ReturnTextRecord.SetValue(ModScheduler.FN_DATE_TIME_DRESSED, ReturnRelativeDateText(ItemDate, SchedulerClock), "")
@@ -721,7 +721,7 @@ Module modScheduler
                 If MatchingRecord Is Nothing Then
                     'Make a copy of the record and append it to failed task file
                     ScheduledTaskRecord.SetValue(FN_DATE_TIME_DRESSED, ScheduledTaskRecord.Value(FN_DATE_TIME, ""), "")
-                    CTextRecord.Insert(FailedTasks, CTextRecord.EnumInsertionTypes.citAddInside, ScheduledTaskRecord.Copy)
+                    CTextRecord.Insert(FailedTasks, CTextRecord.EnumInsertionTypes.itLast, ScheduledTaskRecord.Copy)
                     FailedTaskCount = FailedTaskCount + 1
                 Else
                     'Need to update failed task record with current info

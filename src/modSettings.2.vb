@@ -83,7 +83,7 @@ Partial Module modSettings
             ScheduleDeviceFileReads(VDSDevice.CommandScheduler, filenames, "Reading general settings...", , VDS_FILE_BATCH_GENERAL)
 
         Else
-            If ReturnCode = ReturnCodeEnum.OperationOk Then
+            If ReturnCode = RETURN_CODE_FILE_SUCCESS Then
                 strTemp = Response
             Else
                 strTemp = ""
@@ -108,7 +108,7 @@ Partial Module modSettings
 
                 Case VDS_FILE_GAS_DAY_START
 
-                    strTemp = ReturnBoundedValue(strTemp, 0, 23).ToString()
+                    strTemp = ReturnBoundedValue(Val(strTemp), 0, 23).ToString()
 
                     With frmMain.numConfGenStartingHr
                         .Value = strTemp
@@ -120,7 +120,7 @@ Partial Module modSettings
 
                 Case VDS_FILE_MODBUS_ENABLED
 
-                    strTemp = ReturnBoundedValue(strTemp, 0, 1).ToString()
+                    strTemp = ReturnBoundedValue(Val(strTemp), 0, 1).ToString()
 
                     With frmMain.cbConfGenModBusEn
                         .Enabled = False
@@ -131,12 +131,12 @@ Partial Module modSettings
 
                 Case VDS_FILE_MODBUS_SLAVE_ID
 
-                    strTemp = ReturnBoundedValue(strTemp, 0, 254).ToString()
+                    strTemp = ReturnBoundedValue(Val(strTemp), 0, 254).ToString()
                     PopulateTextControl(frmMain.txtConfGenModBusId, strTemp, strTemp, True)
 
                 Case VDS_FILE_MODBUS_PROTOCOL
 
-                    strTemp = ReturnBoundedValue(strTemp, 0, 1).ToString()
+                    strTemp = ReturnBoundedValue(Val(strTemp), 0, 1).ToString()
                     frmMain.ddModbusProtocol.SelectedIndex = strTemp
                     frmMain.ddModbusProtocol.Tag = strTemp
                     ' This relies on the Modbus-enabled reply having already set the checkbox, so
@@ -146,11 +146,11 @@ Partial Module modSettings
                     frmMain.Label172.Enabled = frmMain.cbConfGenModBusEn.Checked
 
                 Case VDS_FILE_RADIO_DIALOUTSCHEDULE
-                    strTemp = ReturnBoundedValue(strTemp, 0, 144).ToString()
+                    strTemp = ReturnBoundedValue(Val(strTemp), 0, 144).ToString()
 
                     ' Only a successful read updates Tag. On failure the list shows index 144 and
                     ' Tag keeps its previous value.
-                    If ReturnCode = ReturnCodeEnum.OperationOk Then
+                    If ReturnCode = RETURN_CODE_FILE_SUCCESS Then
                         frmMain.ddDialOutTime.SelectedIndex = strTemp
                         frmMain.ddDialOutTime.Tag = strTemp
                     Else
@@ -170,8 +170,8 @@ Partial Module modSettings
 
                 Case VDS_FILE_BATTERY_TYPE
                     'VDS device file 77 can only be read/written to when the device is in service mode!
-                    If ReturnCode = ReturnCodeEnum.OperationOk Then
-                        frmMain.cbBatteryType.SelectedIndex = ReturnBoundedValue(strTemp, 0, 1)
+                    If ReturnCode = RETURN_CODE_FILE_SUCCESS Then
+                        frmMain.cbBatteryType.SelectedIndex = ReturnBoundedValue(Val(strTemp), 0, 1)
                         frmMain.cbBatteryType.Tag = frmMain.cbBatteryType.SelectedIndex
                         DisableControls = New Control() {frmMain.Label64, frmMain.cbBatteryType, frmMain.btnBatteryReplaceMode}
                     End If

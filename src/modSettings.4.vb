@@ -32,7 +32,7 @@ Partial Module modSettings
             Dim Buf As String
             ' A failed read leaves Buf empty, so the controls are filled from empty text or the
             ' "0" defaults below.
-            If ReturnCode = VDSResp.RESPONSE_OK Then Buf = Response Else Buf = ""
+            If ReturnCode = RETURN_CODE_FILE_SUCCESS Then Buf = Response Else Buf = ""
 
             'Allow editing of wakeup interval values
             Dim WakeupControls() As Control = {}

@@ -92,7 +92,7 @@ Partial Module modSettings
         Else
             ' Any reply other than ACK is treated as empty text. Numeric fields then fall to their
             ' lower bound: retries show 0, the timeout shows 5 and dial-in shows unchecked.
-            If ReturnCode = CVDS3000.CommandBoolean.ACK Then
+            If ReturnCode = RETURN_CODE_FILE_SUCCESS Then
                 sData = Response
             Else
                 sData = ""
@@ -454,7 +454,7 @@ Partial Module modSettings
         cCheck = Nothing
 
         'commit data
-        If VDSDevice.DeviceFileCommitCacheIfRequested(True) = CVDS3000.CommandBoolean.ACK Then
+        If VDSDevice.DeviceFileCommitCacheIfRequested(True) = RETURN_CODE_FILE_SUCCESS Then
             'request modem reset
             If bReload And IsRunningOk() Then
                 ' When connected through the modem, the modem system is not reloaded here. A reset
