@@ -330,15 +330,35 @@ Public Class frmMain
 
     Private Sub tmrMain_Tick(sender As Object, e As EventArgs) Handles tmrMain.Tick
         Dim QueueData As StructActionEventQueueData
+        Dim ErrorText As String
+
+        ' The connected page states follow the device's identity and access rights, so they wait
+        ' until the device has been identified
+        If IsRunningOk() AndAlso Not ConnectedDeviceIdentified AndAlso GasMeter.IsConnected AndAlso Not GasMeter.RequestProgressOn Then
+            ConnectedDeviceIdentified = VDSDevice Is Nothing OrElse VDSDevice.Device.Title IsNot Nothing
+            If ConnectedDeviceIdentified Then DisplayStatus()
+        End If
+        ProgressScrollOnOff(GasMeter IsNot Nothing AndAlso GasMeter.RequestProgressOn, "DEVICE")
 
         ' Device operations can pump messages, so the actions below never run nested
         If Not boolRunningActions Then
             boolRunningActions = True
 
+            If GasMeter IsNot Nothing AndAlso GasMeter.HasError Then
+                ErrorText = GasMeter.ErrorMessage
+                GasMeter.HasError = False
+                AppMsgBox(ErrorText, MsgBoxStyle.Exclamation, "")
+            End If
+            If ConnectionFailMessage <> "" Then
+                ErrorText = ConnectionFailMessage
+                ConnectionFailMessage = ""
+                AppMsgBox(ErrorText, MsgBoxStyle.Exclamation, "")
+            End If
+
             ProcessNextScheduledAutomaticOperation()
 
             With AutoOperationControlVariables
-                If .ScheduleDownloads = EnumAutoOperationControlStates.ReadyToStart AndAlso IsRunningOk() AndAlso GasMeter.IsConnected AndAlso Not GasMeter.IsBusy Then
+                If .ScheduleDownloads = EnumAutoOperationControlStates.ReadyToStart AndAlso IsRunningOk() AndAlso ConnectedDeviceIdentified AndAlso Not GasMeter.IsBusy Then
                     .ScheduleDownloads = EnumAutoOperationControlStates.Completed
                     ScheduleAutomaticOperation(AutoOperationConstants.DOWNLOAD_SCHEDULE_START)
                 End If
@@ -356,12 +376,13 @@ Public Class frmMain
                 QueueData.ClickHandler.Invoke(Nothing, Nothing)
             End If
 
+            If CommandScheduler3000 IsNot Nothing Then CommandScheduler3000.ExecuteScheduledCommand()
             If TaskScheduler IsNot Nothing Then TaskScheduler.ExecuteNextTask()
 
             boolRunningActions = False
         End If
 
-        RefreshAccessState()
+        If GasMeter Is Nothing OrElse ConnectedDeviceIdentified Then RefreshAccessState()
         RefreshLinkQuality()
         If ZigbeePortDetector.IsDetecting Or ZigbeePortDetector.RecentlyUpdated Then UpdateZigbeeControls()
         HandleSelectControl()
@@ -373,6 +394,7 @@ Public Class frmMain
             timeConfGenDeviceTime.Value = GasMeter.DeviceTime
             boolSettingDeviceTimeControls = False
         End If
+        DisplayStatus(gStatusMsg)
         lbStatusText.Text = ReturnMultilineText(GlobalStatusText, 1)
     End Sub
 
@@ -516,7 +538,8 @@ Public Class frmMain
     End Sub
 
     Private Sub ConnectionData_TextChanged(sender As Object, e As EventArgs) Handles txtConModemPhone.TextChanged, txtConModemInitString.TextChanged, txtConNetworkHost.TextChanged, txtConNetworkPort.TextChanged, cbConSerial.SelectedIndexChanged, cbConModem.SelectedIndexChanged, tbConType.SelectedIndexChanged
-        If Not boolLoadingConnectionData Then btnSaveConnectionData.Visible = True
+        ' Only the user's edits, not the values loaded into the fields
+        If Not boolLoadingConnectionData And CType(sender, Control).Focused Then btnSaveConnectionData.Visible = True
         If sender Is tbConType Then UpdateConnectButton()
     End Sub
 
