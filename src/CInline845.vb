@@ -991,14 +991,14 @@ Public Class CInline845
 
     ''' <summary>
     ''' Decimals of a command's SDWORD and the kind of its unit: 1 pressure, 2 temperature,
-    ''' 3 volume, 4 volts, 0 none.
+    ''' 3 volume, 4 volts, 0 none. A set command scales as the read command whose value it sets.
     ''' </summary>
     Private Sub ReturnCommandScale(ByVal Command As CMD845, ByRef Decimals As Integer, Optional ByRef UnitKind As Integer = 0)
         Select Case Command
-            Case CMD845.C_RPRS, CMD845.C_RBPRS, CMD845.C_RGOFF, CMD845.C_RPFS, CMD845.C_CPRES
+            Case CMD845.C_RPRS, CMD845.C_RBPRS, CMD845.C_RGOFF, CMD845.C_RPFS, CMD845.C_CPRES, CMD845.C_SBPRS, CMD845.C_SGOFF, CMD845.C_SPFS
                 Decimals = 2
                 UnitKind = 1
-            Case CMD845.C_RTMP, CMD845.C_RTMP2, CMD845.C_RBTMP, CMD845.C_CTEMP
+            Case CMD845.C_RTMP, CMD845.C_RTMP2, CMD845.C_RBTMP, CMD845.C_CTEMP, CMD845.C_SBTMP
                 Decimals = 2
                 UnitKind = 2
             Case CMD845.C_RUVL, CMD845.C_RCVL, CMD845.C_RUVL2, CMD845.C_RCVL2
@@ -1007,7 +1007,8 @@ Public Class CInline845
             Case CMD845.C_RVC1, CMD845.C_RVC2
                 Decimals = 2
                 UnitKind = 4
-            Case CMD845.C_RFPV, CMD845.C_RZCF, CMD845.C_RCFC, CMD845.C_RCFC2, CMD845.C_RUVSF, CMD845.C_RCVSF, CMD845.C_RSG
+            Case CMD845.C_RFPV, CMD845.C_RZCF, CMD845.C_RCFC, CMD845.C_RCFC2, CMD845.C_RUVSF, CMD845.C_RCVSF, CMD845.C_RSG,
+                 CMD845.C_SFPV, CMD845.C_SZCF, CMD845.C_SCFC1, CMD845.C_SCFC2, CMD845.C_SSG
                 Decimals = 4
                 UnitKind = 0
             Case Else

@@ -183,7 +183,8 @@ Partial Public Class CVDS3000
         ' the session end command.
         Me.Cleanup()
         dtConnectTime = Now
-        Me.AuthPassword = ""
+        ' The password to connect with (saved with the device, or -pwd) logs in once the device is identified
+        If LoginPassword <> "" Then Me.Password = LoginPassword Else Me.AuthPassword = ""
         Me.CacheStatRecords = CTextRecord.LoadFile(Me.PathCacheStats, True, True, False, 0.0!, "")
         ' With an unknown channel no stream or task scheduler is created, and only the cache
         ' statistics are loaded.

@@ -8,6 +8,9 @@ Public Class frmLog
 
     Private Sub frmLog_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         lbLog.Items.Clear()
+        ' The window opens on what the console logger has written to its log file so far
+        LogConsole.SaveFile()
+        If IO.File.Exists(LogConsole.PathLog) Then Array.ForEach(IO.File.ReadAllLines(LogConsole.PathLog), AddressOf DisplayLog)
     End Sub
 
     Private Sub frmLog_Resize(sender As System.Object, e As System.EventArgs) Handles MyBase.Resize

@@ -2888,10 +2888,10 @@ Partial Class frmMain
         Me.tabCalibration.Controls.Add(Me.tpCal4)
         Me.tabCalibration.Controls.Add(Me.tpCal5)
         Me.tabCalibration.Controls.Add(Me.tpCal6)
-        Me.tabCalibration.Controls.Add(Me.tpCal7)
         Me.tabCalibration.Controls.Add(Me.tpCal8)
         Me.tabCalibration.Controls.Add(Me.tpCal9)
         Me.tabCalibration.Controls.Add(Me.tpCal10)
+        Me.tabCalibration.Controls.Add(Me.tpCal7)
         Me.tabCalibration.Location = New System.Drawing.Point(10, 39)
         Me.tabCalibration.Enabled = False
         Me.tabCalibration.Name = "tabCalibration"

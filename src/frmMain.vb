@@ -57,6 +57,7 @@ Public Class frmMain
     Private Sub frmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Started already when a test has begun behind the check
         If boolStarted Then Exit Sub
+        CommandLineText = Command()
         SetApplicationInfoAndPaths()
         If Not IsSecurityFileAccepted() Then
             If Not frmCopyProtection.GetAuthenticationKey("Security file not found") Then End
@@ -92,6 +93,8 @@ Public Class frmMain
 
         boolStarted = True
         SetApplicationInfoAndPaths(PathTemplate)
+        DialogOpenFile = New OpenFileDialog
+        DialogSaveFile = New SaveFileDialog
 
         ' Settings.dat with its record types, and the schedule files that SaveScheduleData writes back
         SettingsTextRecords = CTextRecord.LoadFile(PathSettings)
@@ -110,7 +113,6 @@ Public Class frmMain
         LogConsole = New CLogger(PathLogs, "Log_{yyyyMMdd}.txt")
         LogConsole.AddEntry("Application started (" & ReturnAppVersionText("v", True, False) & ")")
 
-        If CommandLineText Is Nothing Then CommandLineText = Command()
         boolCommandLineArgumentsProvided = CommandLineText <> ""
 
         InitialiseDeviceTypeRecords(PathTemplate)
@@ -166,6 +168,14 @@ Public Class frmMain
 
         Select Case ActivePageKey()
             Case PID_DEVICE_INFO
+                ' A VDS3000's status, clock and dates are read once a connection, for the labels
+                If VDSDevice IsNot Nothing AndAlso pageDeviceInfo.Tag IsNot VDSDevice.Device Then
+                    pageDeviceInfo.Tag = VDSDevice.Device
+                    VDSDevice.GetDateTime()
+                    VDSDevice.GetSystemInfo()
+                    VDSDevice.GetBatteryReplaceDate()
+                    VDSDevice.LoadFactoryData()
+                End If
                 If Inline846 IsNot Nothing Then SyncLocalSiteInfoWithInline846()
                 If Inline845 IsNot Nothing Then SyncLocalSiteInfoWithInline845()
                 DisplayDeviceInfoPage()
@@ -336,7 +346,15 @@ Public Class frmMain
         ' until the device has been identified
         If IsRunningOk() AndAlso Not ConnectedDeviceIdentified AndAlso GasMeter.IsConnected AndAlso Not GasMeter.RequestProgressOn Then
             ConnectedDeviceIdentified = VDSDevice Is Nothing OrElse VDSDevice.Device.Title IsNot Nothing
-            If ConnectedDeviceIdentified Then DisplayStatus()
+            ' The device record that the site folder, calibration and reports use is the connected one
+            If ConnectedDeviceIdentified Then UpdateDeviceInfo() : DisplayStatus()
+        End If
+        ' A log-in changes the user's rights after the connected states were set
+        If IsRunningOk() AndAlso ConnectedDeviceIdentified AndAlso VDSDevice IsNot Nothing AndAlso GasMeter.PermissionChanged Then
+            GasMeter.PermissionChanged = False
+            btnSiteUpdate.Enabled = VDSDevice.Device.User.CanAccessFiles
+            btnAlarmsUpdate.Enabled = VDSDevice.Device.User.CanConfigAlarms
+            btnAlarmsReset.Enabled = VDSDevice.Device.User.CanClearAlarms
         End If
         ProgressScrollOnOff(GasMeter IsNot Nothing AndAlso GasMeter.RequestProgressOn, "DEVICE")
 
@@ -489,6 +507,7 @@ Public Class frmMain
             Case "WAKEUP" : LoadConfigWakeupSchedulerPage()
             Case "DATASTREAMING" : LoadConfigDataStreamingPage()
             Case "REPORTFORMAT" : LoadConfigReportFormatPage()
+            Case "INLINE" : If Inline846 IsNot Nothing Then LoadConfigInline846() Else If Inline845 IsNot Nothing Then LoadConfigInline845()
         End Select
     End Sub
 
@@ -544,6 +563,14 @@ Public Class frmMain
     End Sub
 
     Private Sub btnSaveConnectionData_Click(sender As Object, e As EventArgs) Handles btnSaveConnectionData.Click
+        ' SaveConfigData writes Config, so the fields the user edited go there first
+        Config.SelectedChannel = ReturnSelectedChannel()
+        Config.SerialPortName = cbConSerial.Text
+        Config.ModemPortName = cbConModem.Text
+        Config.ModemDialinNumber = txtConModemPhone.Text
+        Config.ModemInitString = txtConModemInitString.Text
+        Config.NetworkHost = txtConNetworkHost.Text
+        Config.NetworkPort = txtConNetworkPort.Text
         SaveConfigData()
     End Sub
 
@@ -566,6 +593,11 @@ Public Class frmMain
 
     Private Sub btnRefreshStatus_Click(sender As Object, e As EventArgs) Handles btnRefreshStatus.Click
         RefreshAccessState(True)
+    End Sub
+
+    Private Sub SiteData_Changed(sender As Object, e As EventArgs) Handles txtSiteClient.TextChanged, txtSiteState.TextChanged, txtSiteCountry.TextChanged, txtSiteCity.TextChanged, txtSiteCode.TextChanged, txtSiteName.TextChanged, txtSiteStreet.TextChanged, txtSiteLatitude.TextChanged, txtSiteLongitude.TextChanged, txtSiteIndexType.TextChanged, txtSiteInlineSerial.TextChanged, txtSiteMeterNumber.TextChanged, txtSiteMeterType.TextChanged, txtSiteMeterPulses.TextChanged, cbSiteTelemetry.SelectedIndexChanged, dateSiteInstall.ValueChanged
+        ' Site details the user edits are saved with the device files
+        If CType(sender, Control).Focused Then boolSaveDeviceSiteData = True
     End Sub
 
     Private Sub btnSiteUpdate_Click(sender As Object, e As EventArgs) Handles btnSiteUpdate.Click
@@ -614,7 +646,7 @@ Public Class frmMain
         Dim PathSaved As String = ""
         Dim Operation As AutoOperationConstants
 
-        If Not IsRunningOk() Then Exit Function
+        If Not IsRunningOk() Then Return False
 
         ProgressScrollOn("DOWNLOAD")
         DisplayStatus("Downloading " & Description & "...")
@@ -637,6 +669,22 @@ Public Class frmMain
 
         If (Result = 1 Or Result = -15) And RawData <> "" Then
             SetupDeviceDirectory()
+            If IsProfile Then
+                ' The profile is combined to the report interval and written through the chosen
+                ' template: the command line's, else the device's, else its device type's ("0" or
+                ' none keeps the device's own format)
+                Dim CombinationData As New StructIntervalCombinationData
+                Dim TemplateData As New StructReportTemplateData
+                Dim PathTemplate As String = FilenameTemplateOverride
+                GasMeter.GetProfileIntervalCombinationData(CombinationData)
+                If CombineProfileIntervalsX(Split(Replace(RawData, vbCr, ""), vbLf), ReturnProfileIntervalForReport(), CombinationData, Lines) Then RawData = Join(Lines, vbCrLf)
+                If PathTemplate = "" Then PathTemplate = Config.PathTemplateReportProfile
+                If PathTemplate = "" Then PathTemplate = CTextRecord.LookUpValue(DeviceTypeRecords, "ID", CInt(GasMeterDeviceType).ToString(), FN_PATH_TEMPLATE_PROFILE)
+                If PathTemplate <> "" And PathTemplate <> "0" AndAlso LoadReportTemplateData(ReturnPathAbsolute(PathTemplates, PathTemplate & IIf(IO.Path.HasExtension(PathTemplate), "", EXT_TEMPLATE)), TemplateData) Then
+                    TemplateData.SubstituteValues = ReturnReportSubstitutionValues()
+                    GetReportText(RawData, RawData, TemplateData)
+                End If
+            End If
             PathSaved = IIf(IsProfile, Config.ProfilePath, Config.EventLogPath) & "\" & VDSSettings.Device.SerialNo & "_" & Format(Now, "yyyyMMdd_HHmmss") & IIf(IsProfile, EXT_PROFILE, EXT_EVENTLOG)
             If SaveToDisk(PathSaved, RawData, PathSaved) Then
                 pathLastDownloadData = PathSaved
@@ -873,8 +921,19 @@ Public Class frmMain
         SaveConfigGeneralPage()
     End Sub
 
+    Private Sub lvInlineConfig_DoubleClick(sender As Object, e As EventArgs) Handles lvInlineConfig.DoubleClick
+        If lvInlineConfig.SelectedItems.Count = 0 Then Exit Sub
+        If Inline846 IsNot Nothing Then EditConfigInline846(lvInlineConfig.SelectedItems(0)) Else If Inline845 IsNot Nothing Then EditConfigInline845(lvInlineConfig.SelectedItems(0))
+    End Sub
+
+    Private Sub btnDevReboot_Click(sender As Object, e As EventArgs) Handles btnDevReboot.Click
+        If VDSDevice IsNot Nothing AndAlso AppMsgBox("Reboot the device?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "") = MsgBoxResult.Yes Then
+            If VDSDevice.RebootDevice() Then Disconnect() Else AppMsgBox("Failed to reboot the device", MsgBoxStyle.Exclamation, "")
+        End If
+    End Sub
+
     Private Sub btnConfGenSyncTime_Click(sender As Object, e As EventArgs) Handles btnConfGenSyncTime.Click
-        frmSyncDeviceTime.SyncDeviceTime(0, True)
+        frmSyncDeviceTime.SyncDeviceTime(1, True)
     End Sub
 
     Private Sub btnEnableSerialChange_Click(sender As Object, e As EventArgs) Handles btnEnableSerialChange.Click
@@ -901,6 +960,28 @@ Public Class frmMain
         SaveConfigAccessControlPage()
     End Sub
 
+    ''' <summary>
+    ''' The chosen user's rights and password are read from the device into the page, in the order
+    ''' SaveConfigAccessControlPage writes them back (the box's index 1-4 is the user type).
+    ''' </summary>
+    Private Sub cbConfAccUsers_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cbConfAccUsers.SelectedIndexChanged
+        Dim UserData As New CVDS3000.VDSUser
+        Dim Index As Integer = 0
+        If cbConfAccUsers.SelectedIndex < 1 OrElse Not IsRunningOk() OrElse VDSDevice Is Nothing Then Exit Sub
+        UserData.UserType = CType(cbConfAccUsers.SelectedIndex, CVDS3000.VDSUserTypes)
+        If VDSDevice.GetUserPermissions(UserData, True) < 1 Then Exit Sub
+        With UserData
+            For Each Granted As Boolean In New Boolean() {.CanRead, .CanClearLog, .CanClearAlarms, .CanClearProfile, .CanConfigAlarms, .CanCalibrate, .CanConfigDate, .CanAccessFiles, .CanReloadApps}
+                clbConfAccPermissions.SetItemChecked(Index, Granted)
+                Index += 1
+            Next
+            txtConfAccPass1.Text = .Password
+            txtConfAccPass2.Text = .Password
+            txtConfAccPass1.Tag = .Password
+        End With
+        btnConfAccUpdate.Enabled = True
+    End Sub
+
     Private Sub btnConfUpdateDisplay_Click(sender As Object, e As EventArgs) Handles btnConfUpdateDisplay.Click
         SaveConfigDisplayPage()
     End Sub
@@ -914,6 +995,10 @@ Public Class frmMain
         lbConfDisplayModes.Items.RemoveAt(Index)
         lbConfDisplayModes.Items.Insert(NewIndex, Item)
         lbConfDisplayModes.SelectedIndex = NewIndex
+        ' The order SaveConfigDisplayPage writes follows the list
+        Item = settings_display_sortorder(Index)
+        settings_display_sortorder(Index) = settings_display_sortorder(NewIndex)
+        settings_display_sortorder(NewIndex) = Item
     End Sub
 
     Private Sub sbConfDisplayExtentedTimeout_ValueChanged(sender As Object, e As EventArgs) Handles sbConfDisplayExtentedTimeout.ValueChanged
@@ -1008,10 +1093,6 @@ Public Class frmMain
         frmSchedule.ShowDialog(Me)
     End Sub
 
-    Private Sub chkSchedulerEnabled_CheckedChanged(sender As Object, e As EventArgs) Handles chkSchedulerEnabled.CheckedChanged
-        SetSummaryScheduledTasksDirty()
-    End Sub
-
 #End Region
 
 #Region "Menu"
@@ -1039,7 +1120,7 @@ Public Class frmMain
     End Sub
 
     Private Sub miSyncDeviceTime_Click(sender As Object, e As EventArgs) Handles miSyncDeviceTime.Click
-        frmSyncDeviceTime.SyncDeviceTime(0, True)
+        frmSyncDeviceTime.SyncDeviceTime(1, True)
     End Sub
 
     Private Sub miTestEmailSMS_Click(sender As Object, e As EventArgs) Handles miTestEmailSMS.Click
@@ -1051,6 +1132,10 @@ Public Class frmMain
     End Sub
 
     Private Sub miImportExportConfig_Click(sender As Object, e As EventArgs) Handles miImportExportConfig.Click
+        Dim Choice As Integer = 0
+        ' The form backs up, or (export_config_mode) restores, the device settings
+        If Not AppListBox("Back up the device settings to a file, or restore them from one:", "Back up...|Restore...", Choice, "Device settings") Then Exit Sub
+        export_config_mode = (Choice = 1)
         frmImportExportConfg.ShowDialog(Me)
     End Sub
 

@@ -512,15 +512,15 @@ Public Class frmSchedule
             ' Val reads only the leading number, so "3x" gives 3 and "" gives 0 before bounding.
             TextRecord.SetValue("RCD", ReturnBoundedValue(Val(txtRecurQtyDaily.Text), 1))
             TextRecord.SetValue("RCW", ReturnBoundedValue(Val(txtRecurQtyWeekly.Text), 1))
-            If Array.IndexOf(ChangedScheduleGroupControls, clbWeekdays) > -1 Then TextRecord.SetValue("WDAYS", ReturnText_CheckedListBoxCheckedItems(clbWeekdays))
-            If Array.IndexOf(ChangedScheduleGroupControls, clbWeekdaysInMonth) > -1 Then TextRecord.SetValue("MWDAYS", ReturnText_CheckedListBoxCheckedItems(clbWeekdaysInMonth))
+            If Array.IndexOf(ChangedScheduleGroupControls, clbWeekdays) > -1 Then TextRecord.SetValue("WDAYS", ReturnText_CheckedListBoxCheckedItems(clbWeekdays, , 3))
+            If Array.IndexOf(ChangedScheduleGroupControls, clbWeekdaysInMonth) > -1 Then TextRecord.SetValue("MWDAYS", ReturnText_CheckedListBoxCheckedItems(clbWeekdaysInMonth, , 3))
             TextRecord.SetValue("RPTP", ReturnText_Enabled_Value_Unit(chkSchedulerRepeat, txtScheduleRepeatPeriod, cbScheduleRepeatUnit))
             TextRecord.SetValue("RPTCNT", ReturnBoundedValue(Val(txtScheduleRepeatCount.Text), 1))
             TextRecord.SetValue("CONPM", ReturnText_Enabled_Value_Unit(chkScheduleSpreadTime, txtScheduleSpreadTime, cbScheduleSpreadTimeUnit))
             ' GetChar is 1-based, so index 0 writes "D" and index 1 writes "W". cbMonthType must
             ' have a selection here.
             TextRecord.SetValue("MTYPE", GetChar("DW", cbMonthType.SelectedIndex + 1))
-            If Array.IndexOf(ChangedScheduleGroupControls, clbMonths) > -1 Then TextRecord.SetValue("MONTHS", ReturnText_CheckedListBoxCheckedItems(clbMonths))
+            If Array.IndexOf(ChangedScheduleGroupControls, clbMonths) > -1 Then TextRecord.SetValue("MONTHS", ReturnText_CheckedListBoxCheckedItems(clbMonths, , 3))
             If Array.IndexOf(ChangedScheduleGroupControls, clbMonthDates) > -1 Then TextRecord.SetValue("MDATES", ReturnText_CheckedListBoxCheckedItems(clbMonthDates, , 0))
             If Array.IndexOf(ChangedScheduleGroupControls, clbWeeksInMonth) > -1 Then TextRecord.SetValue("MWKS", ReturnText_CheckedListBoxCheckedItems(clbWeeksInMonth, , 0, "1,2,3,4,L"))
         End If
@@ -947,8 +947,8 @@ Public Class frmSchedule
 
         With lvScheduleDevices
 
-            intEventsEnabled = ReturnText_CheckBox(chkEvent)
-            intProfileEnabled = ReturnText_CheckBox(chkProfile)
+            intEventsEnabled = ReturnText_CheckBox(chkEvent, "1", "0")
+            intProfileEnabled = ReturnText_CheckBox(chkProfile, "1", "0")
             ' The combo box items and strComboBoxGroupIDs share indexes, so the selected index
             ' gives the group ID. With no selection, the GROUPS_MIXED marker means "leave the
             ' group alone".

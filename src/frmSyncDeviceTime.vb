@@ -106,7 +106,8 @@ Public Class frmSyncDeviceTime
 
     Public Sub ShowForm()
         GlobalData.DialogLoaded = True
-        If Environment.UserInteractive Then
+        ' Mono reports every session as not interactive
+        If Environment.UserInteractive Or Type.GetType("Mono.Runtime") IsNot Nothing Then
             Try
                 ShowDialog(frmMain)
             Catch ex As Exception

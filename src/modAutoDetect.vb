@@ -156,7 +156,8 @@ Module modAutoDetect
           While Not modGlobal.TimeoutExpired(LastReadWatch, WaitAfterReadingFor) And (OverAllReadData.Length < BufferSize)
             'Use readexisting to read if there is data
             ReadAttempts += 1
-            NewData = obj.ReadExisting()
+            ' Mono's ReadExisting waits for data when none has arrived
+            If obj.BytesToRead > 0 Then NewData = obj.ReadExisting() Else NewData = ""
             If NewData <> "" Then
               'Point at which we had a new reading: recalculate if we can stop waiting after this, and restart the read watch
               LastReadWatch = 0

@@ -258,7 +258,7 @@ Module modCalibration
 
                     VDSDevice.LoadPressureUnit()      '   load "PADC" units
 
-                    Calibration.Data.UnitPressureDevice = VDSDevice.PressureUnit(False)
+                    Calibration.Data.UnitPressureDevice = VDSDevice.PressureUnit
                     Calibration.Data.UnitPressureDeviceBase = UNIT_REFERENCE_PRESSURE_ABS
 
                     Calibration.Data.UnitTemperatureDevice = VDSDevice.TemperatureUnit
@@ -573,6 +573,7 @@ Module modCalibration
             frmMain.txtCalIndexArrival.Text = Calibration.Data.Arrival.MeterIndexText   'just in case the underlying meter index reading is needed
 
             WizPages(1).IsNextEnabled = True ' 1.4
+            UpdateCalibForm(ACTION_CALIB_SYNC_TO_STEP)
 
             AppMsgBox("Successfully loaded pre-saved arrival readings", vbInformation, "")
 
@@ -2885,6 +2886,7 @@ CalcDone:
 
         Dim path1 As String, pathVisit As String, pathSite As String
 
+        SetupDeviceDirectory()
         pathSite = Config.CalibPath
 
         path1 = Path.Combine(pathSite, Format(Calibration.Data.Time, "yyMMdd HHmmss"))

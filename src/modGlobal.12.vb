@@ -308,6 +308,7 @@ Partial Module modGlobal
 
         Dim PathTemplate As String
         PathTemplate = PathTemplates & "\GasExplorer format.txt"
+        ReturnedPathTemplateToAssign = PathTemplate
 
         sp(0) = PathSites
         sp(1) = PathTemplates
@@ -328,6 +329,14 @@ Partial Module modGlobal
                     MsgBox("Failed to create path: " & s & vbCrLf & ex.Message.Trim(New Char() {ControlChars.Cr, ControlChars.Lf}), MsgBoxStyle.Exclamation)
                 End Try
             End If
+        Next
+
+        ' The profile report templates: a newer copy beside the program replaces the one in
+        ' PathTemplates, and a missing one is written from the resources
+        Dim TemplateResources() As String = {"ProfTemp_GasExplorer", "ProfTemp_GMTalkDOS", "ProfTemp_GMTalkWin_from_909CH2", "ProfTemp_GMTalkWin", "ProfTemp_PRO_from_909CH2", "ProfTemp_PRO"}
+        For i = 0 To TemplateResources.Length - 1
+            s = PathTemplates & "\" & ReturnTemplatePaths()(i) & EXT_TEMPLATE
+            If Not CopyFileIfNewer(PathTemplatesSource & "\" & ReturnTemplatePaths()(i) & EXT_TEMPLATE, s) AndAlso Not File.Exists(s) Then File.WriteAllText(s, My.Resources.ResourceManager.GetString(TemplateResources(i)))
         Next
 
         ' The debug folder is created only in internal mode.
@@ -576,10 +585,10 @@ Partial Module modGlobal
 
         s = ""
 
-        ' A UNC path, or a path containing ":\" anywhere, is absolute. A path starting with a
-        ' single backslash counts as relative. Example: root "C:\App" and "Sites\A" give
-        ' "C:\App\Sites\A".
-        If RelativePath.StartsWith("\\") Or RelativePath.IndexOf(":\") > -1 Then
+        ' A UNC path, a path containing ":\" anywhere, or a path from the Unix root "/" is
+        ' absolute. A path starting with a single backslash counts as relative. Example: root
+        ' "C:\App" and "Sites\A" give "C:\App\Sites\A".
+        If RelativePath.StartsWith("\\") Or RelativePath.IndexOf(":\") > -1 Or RelativePath.StartsWith("/") Then
             s = RelativePath
         Else
             s = RefRootPath & "\" & RelativePath

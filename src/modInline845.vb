@@ -265,6 +265,61 @@ Module modInline845
     Private ID As Long
 
     ''' <summary>
+    ''' Fills lvInlineConfig with the configuration entries of the connected 845; each value and
+    ''' its unit are read through the 845's text value providers.
+    ''' </summary>
+    Public Sub LoadConfigInline845()
+        Dim Table(,) As Object = {{"Uncorrected volume", CMD845.C_RUVL, CMD845.C_SUVL}, {"Corrected volume", CMD845.C_RCVL, CMD845.C_SCVL},
+                                  {"Pressure full scale", CMD845.C_RPFS, CMD845.C_SPFS}, {"Specific gravity", CMD845.C_RSG, CMD845.C_SSG},
+                                  {"Base pressure", CMD845.C_RBPRS, CMD845.C_SBPRS}, {"Base temperature", CMD845.C_RBTMP, CMD845.C_SBTMP},
+                                  {"Gauge pressure offset", CMD845.C_RGOFF, CMD845.C_SGOFF}}
+        Dim ListView As ListView = frmMain.lvInlineConfig
+
+        ListView.Items.Clear()
+        ReDim ConfigurationInline845.Entries(Table.GetLength(0) - 1)
+        For Index As Integer = 0 To Table.GetLength(0) - 1
+            With ConfigurationInline845.Entries(Index)
+                .Title = CStr(Table(Index, 0))
+                .CommandsRead = {CType(Table(Index, 1), CMD845)}
+                .CommandsWrite = {CType(Table(Index, 2), CMD845)}
+                .Supported = True
+                .lvItem = ListView.Items.Add(.Title)
+                .lvItem.UseItemStyleForSubItems = False
+                .lvItem.SubItems.Add("pending read...").ForeColor = SystemColors.GrayText
+                .lvItem.SubItems.Add("")
+                .lvItem.SubItems.Add("")
+                HandleControlPopulationQueue(.lvItem.SubItems(1), Inline845.ReturnTextValueProvider(.CommandsRead(0), False, PID_CONFIGURATION))
+                HandleControlPopulationQueue(.lvItem.SubItems(2), Inline845.ReturnTextValueProvider(.CommandsRead(0), True, PID_CONFIGURATION))
+            End With
+        Next
+        HandleControlPopulationQueue(Nothing, Nothing, PID_CONFIGURATION)
+        ConfigurationInline845.Initialised = True
+        frmMain.gbInlineConfig.Visible = True
+    End Sub
+
+    ''' <summary>
+    ''' Asks for a new value of the entry shown by Item, writes it with the entry's write command
+    ''' and has the value read again.
+    ''' </summary>
+    Public Sub EditConfigInline845(ByVal Item As ListViewItem)
+        Dim ValueText As String
+        Dim ErrorMessage As String = ""
+
+        For Each Entry As StructConfigEntry845 In ConfigurationInline845.Entries
+            If Entry.lvItem Is Item Then
+                ValueText = Item.SubItems(1).Text
+                If frmGetInput.GetInputText(ValueText, ValueText, "New value of " & Entry.Title & ":", "Inline configuration") Then
+                    If Inline845.SetCommandValue(Entry.CommandsWrite, ValueText, ErrorMessage) Then
+                        HandleControlPopulationQueue(Item.SubItems(1), Inline845.ReturnTextValueProvider(Entry.CommandsRead(0), False, PID_CONFIGURATION))
+                    Else
+                        AppMsgBox("Failed to set " & Entry.Title & ": " & ErrorMessage, MsgBoxStyle.Exclamation, "")
+                    End If
+                End If
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
     ''' The structure is passed ByRef, so the caller's copy receives these settings. Fields not
     ''' assigned here keep their earlier values.
     ''' </summary>

@@ -664,6 +664,74 @@ Module modInline846
     ''' </summary>
     Public ConfigurationInline846 As New StructConfiguration846
 
+    ''' <summary>
+    ''' Fills lvInlineConfig with the configuration entries of the connected 846 and has its task
+    ''' scheduler read each one (TASK_POPULATE_CONFIG_ENTRY). The units, fixed/auto and fixed value
+    ''' commands of an entry are the device's command specs.
+    ''' </summary>
+    Public Sub LoadConfigInline846()
+        Dim Table(,) As Object = {{"Pressure", &H4000US}, {"Auxilliary pressure", &H4001US}, {"Temperature", &H4002US}, {"Case temperature", &H4003US},
+                                  {"Super compressibility factor (FPV)", &H4020US}, {"Pressure correction factor", &H4021US}, {"Temperature correction factor", &H4022US},
+                                  {"Correction factor", &H4034US}, {"Specific Gravity of Gas", &H4050US}, {"Percentage CO₂ of Gas", &H4051US}, {"Percentage Nitrogen of Gas", &H4052US},
+                                  {"Fixed pressure", &H4095US}, {"Fixed auxilliary pressure", &H4099US}, {"Fixed temperature", &H4096US}, {"Fixed case temperature", &H4097US},
+                                  {"Fixed FPV", &H4098US}, {"Base temperature", &H4054US}, {"Base pressure", &H4053US}, {"Gauge offset (zone pressure)", &H4055US},
+                                  {"Pressure units", &H4060US}, {"Temperature units", &H4061US}, {"Volumetric units", &H4062US}, {"Vol Scale Factor", &H4063US}, {"FPV Type", &H4023US}}
+        Dim ListView As ListView = frmMain.lvInlineConfig
+
+        ListView.Items.Clear()
+        ReDim ConfigurationInline846.Entries(Table.GetLength(0) - 1)
+        For Index As Integer = 0 To Table.GetLength(0) - 1
+            With ConfigurationInline846.Entries(Index)
+                .Title = CStr(Table(Index, 0))
+                .Command = CUShort(Table(Index, 1))
+                Inline846.GetCommandSpecs(.Command, .CommandUnits, .CommandFixedAuto, .CommandFixedValue)
+                .ValueText = ""
+                .ErrorMessage = ""
+                .Supported = True
+                .lvItem = ListView.Items.Add(.Title)
+                .lvItem.UseItemStyleForSubItems = False
+                .lvItem.SubItems.Add("pending read...").ForeColor = SystemColors.GrayText
+                .lvItem.SubItems.Add("")
+                .lvItem.SubItems.Add("")
+            End With
+            Inline846.TaskScheduler.RegisterTask(TASK_POPULATE_CONFIG_ENTRY, Index)
+        Next
+        ConfigurationInline846.Initialised = True
+        frmMain.gbInlineConfig.Visible = True
+    End Sub
+
+    ''' <summary>
+    ''' Asks for a new value of the entry shown by Item (an option list for a lookup value) and
+    ''' writes it to the 846: to the fixed value command while the entry is fixed, else to its own
+    ''' command. The entry is then read again.
+    ''' </summary>
+    Public Sub EditConfigInline846(ByVal Item As ListViewItem)
+        Dim ValueText As String
+        Dim Options() As String = {}
+        Dim ErrorMessage As String = ""
+        Dim Accepted As Boolean
+
+        For Index As Integer = 0 To ConfigurationInline846.Entries.Length - 1
+            With ConfigurationInline846.Entries(Index)
+                If .lvItem Is Item Then
+                    ValueText = .ValueText
+                    If .ValueType = N_LOOKUP AndAlso Inline846.GetDeviceTextEntries(.Command, Options) Then
+                        Accepted = frmGetInput.GetInputList(Join(Options.Select(Function(Text, i) i & ":" & Text).ToArray(), "|"), ValueText, "", "New value of " & .Title & ":", "Inline configuration")
+                    Else
+                        Accepted = frmGetInput.GetInputText(ValueText, .ValueText, "New value of " & .Title & ":", "Inline configuration")
+                    End If
+                    If Accepted Then
+                        If Inline846.SetDeviceValue(CUShort(IIf(.IsFixed And .CommandFixedValue > 0, .CommandFixedValue, .Command)), ValueText, ErrorMessage) Then
+                            Inline846.TaskScheduler.RegisterTask(TASK_POPULATE_CONFIG_ENTRY, Index)
+                        Else
+                            AppMsgBox("Failed to set " & .Title & ": " & ErrorMessage, MsgBoxStyle.Exclamation, "")
+                        End If
+                    End If
+                End If
+            End With
+        Next
+    End Sub
+
     '//////////////////////////////////////////////////////////////////////////////////////
     Public Sub GetProfileIntervalCombinationData846(ByRef ProfileIntervalCombinationData As StructIntervalCombinationData)
 

@@ -298,7 +298,7 @@ Module modReport
                 Next
             End If
         End With
-        ErrorMessage = Join(Errors.ToArray, vbCrLf)
+        ErrorMessage = String.Join(vbCrLf, Errors)
         ReportText = Join(Output, vbCrLf)
     End Sub
 

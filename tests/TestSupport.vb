@@ -11,11 +11,14 @@ Public Module TestSupport
 
     ''' <summary>
     ''' The program's main window (its default instance, which the modules use), started behind the
-    ''' copy-protection check on the given data folder and shown.
+    ''' copy-protection check on the given data folder and shown. A test that drives the command line
+    ''' sets CommandLineText before it calls this.
     ''' </summary>
     Public Function StartMainWindow(dataFolder As String) As frmMain
         Dim main As frmMain = Global.VALRETEC.My.MyProject.Forms.frmMain
         main.PathAppData = dataFolder
+        ' The test host's own arguments are not the program's command line
+        If CommandLineText Is Nothing Then CommandLineText = ""
         main.StartAfterAuthentication()
         main.Show()
         Pump()
@@ -26,6 +29,7 @@ Public Module TestSupport
     Public Sub CloseMainWindow()
         If Global.VALRETEC.My.MyProject.Forms.frmMain IsNot Nothing Then Global.VALRETEC.My.MyProject.Forms.frmMain.Close()
         Global.VALRETEC.My.MyProject.Forms.frmMain = Nothing
+        CommandLineText = Nothing
         Pump()
     End Sub
 

@@ -45,6 +45,7 @@ Public Class Vds3000Meter
         Public Files As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Public Uncommitted As Integer
         Public FreezeMinutes As Integer, FreezeSetAt As Date
+        Public ProfileCrcErrors As Integer                  ' profile replies still to send with a wrong CRC
     End Class
 
     Private ReadOnly M As State
@@ -217,14 +218,12 @@ Public Class Vds3000Meter
                 Return "SUCCESS: event log cleared."
             Case "ps", "pf", "ft"
                 Dim name As String = If(cmd = "ps", "sitedata", If(cmd = "pf", "factorydate", arg))
-                If name.ToLowerInvariant() = "#002" AndAlso User <> "ADMINISTRATOR" Then Return ACCESS_DENIED
                 If Not M.Files.TryGetValue(name, data) Then Return "FAIL: file not found."
                 ' Lines end CR in the meter and CR LF on the wire; the CRC is over the stored text.
                 Return data.Replace(vbCr, vbCrLf) & vbCrLf & "[CRC:" & Crc16(data) & "]"
             Case "fw", "fu", "fd", "xt"
                 Dim name As String = If(cmd = "fu" AndAlso arg.Contains(","), arg.Substring(0, arg.LastIndexOf(",")), arg)
                 If name = "" Then Return "FAIL: no file name."
-                If (name = "#002" OrElse name = "#003") AndAlso User <> "ADMINISTRATOR" Then Return ACCESS_DENIED
                 If cmd = "fw" OrElse cmd = "xt" Then
                     ' From revision 245 the meter replaces an existing file itself.
                     Target = name
@@ -381,7 +380,9 @@ Public Class Vds3000Meter
             lines += 1
         Loop
         If lines = 0 Then Return "SUCCESS: no profiles available to read."
-        Return body.ToString() & vbCrLf & "[CRC:" & Crc16(body.ToString()) & "]"
+        Dim crc As Integer = Crc16(body.ToString())
+        If M.ProfileCrcErrors > 0 Then M.ProfileCrcErrors -= 1 : crc = crc Xor 1
+        Return body.ToString() & vbCrLf & "[CRC:" & crc & "]"
     End Function
 
     ''' <summary>"er dd/MM/yy": header, the events since that day, then the CRC of those lines.</summary>
@@ -577,6 +578,7 @@ Public Class Vds3000Meter
                         End If
                     Next
                 Case "flow" : s.Flow = Number(value)
+                Case "profile-crc-errors" : s.ProfileCrcErrors = CInt(Number(value))
                 Case "profile"
                     s.ProfileStart = DataDate(String.Join(" ", words, 0, words.Length - 1))
                     s.ProfileMinutes = CInt(Number(words(words.Length - 1)))
