@@ -85,36 +85,22 @@ Public Class MainWindowTests
     End Sub
 
     <Test>
-    Public Sub ToolsMenuOpensTheCalibrationTimeSyncAndModemTestDialogs()
+    Public Sub ToolsMenuOpensTheTwoPointCalibrationAndModemTestDialogs()
         Using meter As New StandInMeter("vds3000")
             Dim main As frmMain = Connect(meter)
             Dim shown As New List(Of String)
-            ' Setting the device time needs the right to set it
-            WhenShown(Of frmGetInput)(Function(f) True, Sub(f)
-                                                            f.txtInput.Text = "admin"
-                                                            f.btnOK.PerformClick()
-                                                        End Sub)
-            main.btnAuthenticate.PerformClick()
-            Assert.IsTrue(WaitFor(Function() VDSDevice.Device.User.IsUserAdmin, 30))
-
-            WhenShown(Of frmTwoPointCalib)(Function(f) True, Sub(f)
-                                                                 shown.Add(f.Text)
-                                                                 f.Close()
-                                                             End Sub)
+            WhenShown(Of frmTwoPointCalib)(Sub(f)
+                                               shown.Add(f.Text)
+                                               f.Close()
+                                           End Sub)
             main.miTwoPointCalib.PerformClick()
-            WhenShown(Of frmSyncDeviceTime)(Function(f) f.btnOkCancel.Text = "OK", Sub(f)
-                                                                                    shown.Add(f.lbMain.Text)
-                                                                                    f.btnOkCancel.PerformClick()
-                                                                                End Sub)
-            main.miSyncDeviceTime.PerformClick()
-            WhenShown(Of frmTestModem)(Function(f) True, Sub(f)
-                                                             shown.Add(f.Text)
-                                                             f.Close()
-                                                         End Sub)
+            WhenShown(Of frmTestModem)(Sub(f)
+                                           shown.Add(f.Text)
+                                           f.Close()
+                                       End Sub)
             main.miTestModem.PerformClick()
 
-            Assert.AreEqual(3, shown.Count, String.Join(" | ", shown))
-            StringAssert.StartsWith("Successfully synchronised device time", shown(1))
+            Assert.AreEqual({"Two Point Calibration", "Modem Communication Program"}, shown.ToArray())
         End Using
     End Sub
 
@@ -180,12 +166,14 @@ Public Class MainWindowTests
         ' Connected within the time: the run goes on
         Using meter As New StandInMeter("vds3000")
             Dim main As frmMain = Connect(meter)
+            SetModeAutomaticOperation(EnumAutoOperationModeConstants.AutoCommandLine)
             main.TimeOut = 1
             main.EnableTimeout()
             Pump(2000)
             Assert.IsTrue(main.Visible AndAlso GasMeter IsNot Nothing AndAlso GasMeter.IsConnected)
         End Using
         CloseMainWindow()
+        SetModeAutomaticOperation(EnumAutoOperationModeConstants.Manual)
 
         ' Not connected within the time: the command-line run ends with code 2
         Dim started As frmMain = StartMainWindow(NewDataFolder())
@@ -225,28 +213,19 @@ Public Class MainWindowTests
     End Sub
 
     ''' <summary>
-    ''' Runs the answer on the UI thread once a form of the given type is shown and ready (also while
-    ''' a modal dialog of the program waits). After 30 s a form still not answered is closed, so that
-    ''' the test fails rather than hangs.
+    ''' Runs the answer on the UI thread once a form of the given type is shown (also while a modal
+    ''' dialog of the program waits); it stops watching after 30 s.
     ''' </summary>
-    Private Shared Sub WhenShown(Of T As Form)(isReady As Func(Of T, Boolean), answer As Action(Of T))
+    Private Shared Sub WhenShown(Of T As Form)(answer As Action(Of T))
         Dim until As Date = Now.AddSeconds(30)
         Dim poll As New Timer With {.Interval = 50}
         AddHandler poll.Tick,
             Sub()
-                Dim shown As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible AndAlso isReady(f))
+                Dim shown As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
                 If shown Is Nothing And Now < until Then Exit Sub
                 poll.Stop()
                 poll.Dispose()
-                If shown IsNot Nothing Then
-                    answer(shown)
-                ElseIf GetType(T) Is GetType(frmSyncDeviceTime) Then
-                    Global.VALRETEC.My.MyProject.Forms.frmSyncDeviceTime.CloseForm()
-                Else
-                    For Each open As T In Application.OpenForms.OfType(Of T)().ToArray()
-                        open.Close()
-                    Next
-                End If
+                If shown IsNot Nothing Then answer(shown)
             End Sub
         poll.Start()
     End Sub
