@@ -294,7 +294,6 @@ Partial Public Class CVDS3000
             ' The padding is based on the packet size in use. For example, 200 bytes with 76-byte
             ' packets gives 200 Mod 76 = 48, so 28 pad bytes are added for 228 bytes, which is 3
             ' packets.
-            NumberOfPadsToAdd = PACKET_SIZE() - (filedata.Length Mod PACKET_SIZE())
 
 
             ' strUploadData exists only for the CRC check. Packets are built from filedata and

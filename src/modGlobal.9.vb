@@ -105,6 +105,7 @@ Partial Module modGlobal
                 Else
                     'Exit
                     AutoExitApplication(ErrorMessage, 1)
+                    OutputUsageToConsole()
                 End If
 
             Case AutoOperationConstants.PARSE_CONNECT_TEXT_RECORD

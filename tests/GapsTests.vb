@@ -2,31 +2,8 @@
 ' helpers; issue 3 item 6: the start-up check of the security file.
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class GapsTests
+    Inherits DialogWatchingFixture
 
-    Private WithEvents DialogWatch As Timer
-    Private Dialogs As New List(Of String)
-
-    <SetUp>
-    Public Sub SetUp()
-        Dialogs.Clear()
-        DialogWatch = New Timer With {.Interval = 200, .Enabled = True}
-    End Sub
-
-    ' A message box that a job shows is noted and closed, so that it cannot block the test.
-    Private Sub DialogWatch_Tick(sender As Object, e As EventArgs) Handles DialogWatch.Tick
-        For Each form As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-            If form.GetType().Name = "MessageBoxForm" Then
-                Dialogs.Add(CStr(form.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form)))
-                form.Close()
-            End If
-        Next
-    End Sub
-
-    <TearDown>
-    Public Sub TearDown()
-        DialogWatch.Dispose()
-        CloseMainWindow()
-    End Sub
 
     Private Shared Function Names(first As CTextRecord) As String
         Dim list As New List(Of String)
@@ -50,16 +27,6 @@ Public Class GapsTests
         Assert.AreEqual("a,b,c,d", Names(head))
         Assert.AreEqual("b", middle.Value("NAME", ""))
     End Sub
-
-    Private Function Connect(meter As StandInMeter) As frmMain
-        Dim main As frmMain = StartMainWindow(NewDataFolder())
-        main.tbConType.SelectedIndex = 3
-        main.txtConNetworkHost.Text = "127.0.0.1"
-        main.txtConNetworkPort.Text = meter.Port.ToString()
-        main.btnConnect.PerformClick()
-        Assert.IsTrue(WaitFor(Function() GasMeter IsNot Nothing AndAlso GasMeter.IsConnected, 90), ConnectionFailMessage)
-        Return main
-    End Function
 
     <Test>
     Public Sub TextReadFromTheDeviceIsBoundedBeforeItReachesItsControl()

@@ -38,8 +38,8 @@ Public Class InlineTests
     ' closed.
     Private Sub DialogWatch_Tick(sender As Object, e As EventArgs) Handles DialogWatch.Tick
         For Each form As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-            If form.GetType().Name = "MessageBoxForm" Then
-                Dialogs.Add(CStr(form.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form)))
+            If IsMessageBox(form) Then
+                Dialogs.Add(MessageText(form))
                 Select Case CType(form.GetType().GetField("msgbox_buttons", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form), MessageBoxButtons)
                     Case MessageBoxButtons.OK, MessageBoxButtons.OKCancel : form.DialogResult = DialogResult.OK
                     Case Else : form.Close()

@@ -6,10 +6,7 @@ Public Class MainWindowTests
 
     <TearDown>
     Public Sub TearDown()
-        For Each window As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) Not TypeOf f Is frmMain).ToArray()
-            window.Close()
-        Next
-        CloseMainWindow()
+        CloseWindows()
         AuthenticatedFeatures.Support84X = False
         Config.ExpectedDeviceType = ""
         SetModeAutomaticOperation(EnumAutoOperationModeConstants.Manual)
@@ -185,17 +182,6 @@ Public Class MainWindowTests
     End Sub
 
 #Region "Helpers"
-
-    ''' <summary>The main window on a new data folder, connected over the Network type to the stand-in.</summary>
-    Private Shared Function Connect(meter As StandInMeter, Optional main As frmMain = Nothing) As frmMain
-        If main Is Nothing Then main = StartMainWindow(NewDataFolder())
-        main.tbConType.SelectedIndex = 3
-        main.txtConNetworkHost.Text = "127.0.0.1"
-        main.txtConNetworkPort.Text = meter.Port.ToString()
-        main.btnConnect.PerformClick()
-        Assert.IsTrue(WaitFor(Function() GasMeter IsNot Nothing AndAlso GasMeter.IsConnected AndAlso ConnectedDeviceIdentified, 90), ConnectionFailMessage)
-        Return main
-    End Function
 
     Private Shared Function Node(main As frmMain, key As String) As TreeNode
         Return main.tvNavigate.Nodes.Find(key, True).Single()

@@ -237,10 +237,7 @@ Public Class OfflineJobTests
     ''' <summary>Closes the test's windows, the main window last.</summary>
     Friend Shared Sub CloseWindows()
         If Rescue IsNot Nothing Then Rescue.Stop()
-        For Each window As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) Not TypeOf f Is frmMain).ToArray()
-            window.Close()
-        Next
-        CloseMainWindow()
+        TestSupport.CloseWindows()
     End Sub
 
     ''' <summary>The main window started on the folder, with its Advanced tools window opened from the menu.</summary>
@@ -269,33 +266,6 @@ Public Class OfflineJobTests
         Return CTextRecord.LoadFile(filePath)
     End Function
 
-    ''' <summary>
-    ''' Runs the answer on the UI thread as soon as a form of the given type is shown (also while a
-    ''' modal dialog of the program waits), once.
-    ''' </summary>
-    Friend Shared Sub WhenShown(Of T As Form)(answer As Action(Of T))
-        WhenShown(Function(f) TypeOf f Is T, Sub(f) answer(DirectCast(f, T)))
-    End Sub
-
-    Private Shared Sub WhenShown(isWanted As Func(Of Form, Boolean), answer As Action(Of Form))
-        Dim poll As New Timer With {.Interval = 50}
-        AddHandler poll.Tick,
-            Sub()
-                Dim shown As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso isWanted(f))
-                If shown Is Nothing Then Exit Sub
-                poll.Stop()
-                poll.Dispose()
-                answer(shown)
-            End Sub
-        poll.Start()
-    End Sub
-
-    ''' <summary>Presses the button of the next message box whose text (without "&amp;") is given.</summary>
-    Private Shared Sub WhenMessageBox(buttonText As String)
-        WhenShown(Function(f) f.GetType().Name = "MessageBoxForm",
-                  Sub(box) FindControls(Of Button)(box).First(Function(b) b.Text.Replace("&", "") = buttonText).PerformClick())
-    End Sub
-
     ''' <summary>Answers the next file dialog (Mono's own dialog form) with the given full path.</summary>
     Private Shared Sub WhenFileDialog(filePath As String)
         WhenShown(Function(f) f.GetType().FullName = "System.Windows.Forms.CommonDialog+DialogForm",
@@ -304,10 +274,6 @@ Public Class OfflineJobTests
                 FindControls(Of Button)(dialog).First(Function(b) b.Text = "Open" OrElse b.Text = "Save").PerformClick()
             End Sub)
     End Sub
-
-    Private Shared Function FindControls(Of T As Control)(parent As Control) As IEnumerable(Of T)
-        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) If(TypeOf c Is T, {DirectCast(c, T)}, {}).Concat(FindControls(Of T)(c)))
-    End Function
 
     Private Shared Sub ChooseAndConfirm(input As frmGetInput, itemText As String)
         input.cbInput.SelectedIndex = input.cbInput.Items.IndexOf(itemText)

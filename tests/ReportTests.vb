@@ -1,31 +1,8 @@
 ' Issue 4: the profile report (interval combination and templates) and the command code table.
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class ReportTests
+    Inherits DialogWatchingFixture
 
-    Private WithEvents DialogWatch As Timer
-    Private Dialogs As New List(Of String)
-
-    <SetUp>
-    Public Sub SetUp()
-        Dialogs.Clear()
-        DialogWatch = New Timer With {.Interval = 200, .Enabled = True}
-    End Sub
-
-    ' A message box that a job shows is noted and closed, so that it cannot block the test.
-    Private Sub DialogWatch_Tick(sender As Object, e As EventArgs) Handles DialogWatch.Tick
-        For Each form As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-            If form.GetType().Name = "MessageBoxForm" Then
-                Dialogs.Add(CStr(form.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form)))
-                form.Close()
-            End If
-        Next
-    End Sub
-
-    <TearDown>
-    Public Sub TearDown()
-        DialogWatch.Dispose()
-        CloseMainWindow()
-    End Sub
 
     ' A VDS3000 profile: 15-minute rows, one out of order, and a state channel.
     Private Const PROFILE_SOURCE As String =

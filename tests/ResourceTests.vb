@@ -1,31 +1,8 @@
 ' Issue 7: the program's resources and the forms' own resource files.
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class ResourceTests
+    Inherits DialogWatchingFixture
 
-    Private WithEvents DialogWatch As Timer
-    Private Dialogs As New List(Of String)
-
-    <SetUp>
-    Public Sub SetUp()
-        Dialogs.Clear()
-        DialogWatch = New Timer With {.Interval = 200, .Enabled = True}
-    End Sub
-
-    ' A message box that a job shows is noted and closed, so that it cannot block the test.
-    Private Sub DialogWatch_Tick(sender As Object, e As EventArgs) Handles DialogWatch.Tick
-        For Each form As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-            If form.GetType().Name = "MessageBoxForm" Then
-                Dialogs.Add(CStr(form.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form)))
-                form.Close()
-            End If
-        Next
-    End Sub
-
-    <TearDown>
-    Public Sub TearDown()
-        DialogWatch.Dispose()
-        CloseMainWindow()
-    End Sub
 
     <Test>
     Public Sub QuestionMarkOnTheCommandLinePrintsTheUsageAndExits()
@@ -56,12 +33,7 @@ Public Class ResourceTests
     <Test>
     Public Sub CalibrationReportFromACalFileHasNoTokenLeft()
         Using meter As New StandInMeter("vds3000")
-            Dim main As frmMain = StartMainWindow(NewDataFolder())
-            main.tbConType.SelectedIndex = 3
-            main.txtConNetworkHost.Text = "127.0.0.1"
-            main.txtConNetworkPort.Text = meter.Port.ToString()
-            main.btnConnect.PerformClick()
-            Assert.IsTrue(WaitFor(Function() GasMeter IsNot Nothing AndAlso GasMeter.IsConnected AndAlso ConnectedDeviceIdentified, 90), ConnectionFailMessage)
+            Connect(meter)
 
             ' The calibration record of the connected meter, saved as a .cal file
             Dim path As String = IO.Path.Combine(NewDataFolder(), "visit.cal")

@@ -150,10 +150,6 @@ Public Class SchedulerTests
         Return OfflineJobTests.StartMain(folder)
     End Function
 
-    Private Shared Sub WhenShown(Of T As Form)(answer As Action(Of T))
-        OfflineJobTests.WhenShown(answer)
-    End Sub
-
     Private Shared Sub WriteRecords(filePath As String, ParamArray records As String())
         OfflineJobTests.WriteRecords(filePath, records)
     End Sub

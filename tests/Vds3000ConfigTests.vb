@@ -26,12 +26,13 @@ Public Class Vds3000ConfigTests
         MessageBoxAnswerer.Dispose()
     End Sub
 
-    <Test, Ignore("Open fault (issue 8): after a log-in with the saved password the user is USER2, but its file rights are not yet seen at this point")>
+    <Test>
     Public Sub ConnectsOverTheNetworkAndLogsInWithTheDevicePassword()
         Using meter As New StandInMeter("vds3000")
             Dim main As frmMain = Connect(meter, "oper")
             Assert.AreEqual("USER2", VDSDevice.Device.User.Username)
-            Assert.IsTrue(VDSDevice.Device.User.CanAccessFiles)
+            ' The rights follow the log-in with one more command ("sa")
+            Assert.IsTrue(WaitFor(Function() VDSDevice.Device.User.CanAccessFiles, 30))
             Assert.IsFalse(VDSDevice.Device.User.IsUserAdmin)
             Assert.AreEqual("Connected", main.lblConnection.Text)
             Assert.AreEqual("Disconnect", main.btnConnect.Text)
@@ -246,12 +247,8 @@ Public Class Vds3000ConfigTests
     Private Shared Function Connect(meter As StandInMeter, Optional password As String = "") As frmMain
         ModeAutomaticOperation = EnumAutoOperationModeConstants.Manual
         Dim main As frmMain = StartMainWindow(NewDataFolder())
-        main.tbConType.SelectedIndex = 3
-        main.txtConNetworkHost.Text = "127.0.0.1"
-        main.txtConNetworkPort.Text = meter.Port.ToString()
         Config.LoginPassword = password
-        main.btnConnect.PerformClick()
-        Assert.IsTrue(WaitFor(Function() GasMeter IsNot Nothing AndAlso GasMeter.IsConnected AndAlso ConnectedDeviceIdentified, 90), ConnectionFailMessage)
+        TestSupport.Connect(meter, main)
         If password <> "" Then Assert.IsTrue(WaitFor(Function() VDSDevice.Device.User.Username <> "", 30), "not logged in")
         Return main
     End Function
@@ -276,28 +273,11 @@ Public Class Vds3000ConfigTests
     End Function
 
     Private Sub AnswerMessageBoxes(sender As Object, e As EventArgs)
-        For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f.GetType().Name = "MessageBoxForm").ToArray()
-            Messages.Add(CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box)))
+        For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso IsMessageBox(f)).ToArray()
+            Messages.Add(MessageText(box))
             FindControls(Of Button)(box).First().PerformClick()
         Next
     End Sub
-
-    ''' <summary>Runs the answer on the UI thread as soon as a form of the given type is shown, once.</summary>
-    Private Shared Sub WhenShown(Of T As Form)(answer As Action(Of T))
-        Dim poll As New Timer With {.Interval = 50}
-        AddHandler poll.Tick,
-            Sub()
-                Dim shown As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
-                If shown Is Nothing Then Exit Sub
-                poll.Dispose()
-                answer(shown)
-            End Sub
-        poll.Start()
-    End Sub
-
-    Private Shared Function FindControls(Of T As Control)(parent As Control) As IEnumerable(Of T)
-        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) If(TypeOf c Is T, {DirectCast(c, T)}, {}).Concat(FindControls(Of T)(c)))
-    End Function
 
 #End Region
 

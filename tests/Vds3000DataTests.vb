@@ -14,10 +14,7 @@ Public Class Vds3000DataTests
     Public Sub TearDown()
         If Guard IsNot Nothing Then Guard.Dispose()
         Guard = Nothing
-        For Each window As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) Not TypeOf f Is frmMain).ToArray()
-            window.Close()
-        Next
-        CloseMainWindow()
+        CloseWindows()
         If Unanswered.Count > 0 Then Assert.Fail("Unanswered message: " & String.Join(" / ", Unanswered))
     End Sub
 
@@ -56,7 +53,7 @@ Public Class Vds3000DataTests
             main.txtDowProfDays.Text = "1"
             ' "Downloaded profile data is corrupt! Do you want to try again?"
             Dim asked As Boolean = False
-            WhenShown(Function(f) f.GetType().Name = "MessageBoxForm",
+            WhenShown(AddressOf IsMessageBox,
                       Sub(box)
                           asked = True
                           ClickButton(box, "Yes")
@@ -87,7 +84,7 @@ Public Class Vds3000DataTests
             main.txtAlarmsValue.Text = "45"
             main.clbAlarmsType.SetItemChecked(1, True)
             Dim updated As Boolean = False
-            WhenShown(Function(f) f.GetType().Name = "MessageBoxForm",
+            WhenShown(AddressOf IsMessageBox,
                       Sub(box)
                           updated = True
                           ClickButton(box, "OK")
@@ -195,7 +192,7 @@ Public Class Vds3000DataTests
                     form.txtCalP1.Text = "10"
                     form.btnCalP1.PerformClick()
                     form.txtCalP2.Text = "30"
-                    WhenShown(Function(f) f.GetType().Name = "MessageBoxForm",
+                    WhenShown(AddressOf IsMessageBox,
                               Sub(box)
                                   calibrated = True
                                   ClickButton(box, "OK")
@@ -239,42 +236,10 @@ Public Class Vds3000DataTests
     ''' message box that stays unanswered for 3 s is noted and closed.
     ''' </summary>
     Private Function Connect(meter As StandInMeter) As frmMain
-        Dim seen As New Dictionary(Of Form, Date)
         Unanswered.Clear()
-        Guard = New Timer With {.Interval = 250}
-        AddHandler Guard.Tick,
-            Sub()
-                For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f.GetType().Name = "MessageBoxForm").ToArray()
-                    If Not seen.ContainsKey(box) Then seen(box) = Now
-                    If (Now - seen(box)).TotalSeconds > 3 Then
-                        Dim text As Reflection.FieldInfo = box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                        Unanswered.Add(If(text Is Nothing, box.Text, CStr(text.GetValue(box))))
-                        FindControls(Of Button)(box).First().PerformClick()
-                    End If
-                Next
-            End Sub
-        Guard.Start()
-        ModeAutomaticOperation = EnumAutoOperationModeConstants.Manual
-        Dim main As frmMain = StartMainWindow(NewDataFolder())
-        main.tbConType.SelectedIndex = 3
-        main.txtConNetworkHost.Text = "127.0.0.1"
-        main.txtConNetworkPort.Text = meter.Port.ToString()
-        main.btnConnect.PerformClick()
-        Assert.IsTrue(WaitFor(Function() GasMeter IsNot Nothing AndAlso GasMeter.IsConnected AndAlso ConnectedDeviceIdentified, 90), ConnectionFailMessage)
-        Return main
+        Guard = StartMessageBoxGuard(3, Unanswered)
+        Return TestSupport.Connect(meter)
     End Function
-
-    ''' <summary>Logs in with the administrator's password through the connection page's Authenticate button.</summary>
-    Private Shared Sub LogInAsAdministrator(main As frmMain)
-        main.DisplayPage(PID_CONNECT)
-        WhenShown(Of frmGetInput)(Sub(input)
-                                      input.txtInput.Text = "admin"
-                                      input.btnOK.PerformClick()
-                                  End Sub)
-        main.btnAuthenticate.PerformClick()
-        ' The main window takes up the new rights on its next tick
-        Assert.IsTrue(WaitFor(Function() VDSDevice.Device.User.IsUserAdmin AndAlso Not GasMeter.PermissionChanged, 30))
-    End Sub
 
     ''' <summary>
     ''' A copy of the stand-in's data file in a new folder, its lines changed by the given function.
@@ -303,49 +268,9 @@ Public Class Vds3000DataTests
         Assert.AreEqual(expectedIndex, main.tabCalibration.SelectedIndex)
     End Sub
 
-    ''' <summary>Brings the tab page that holds the control to the front, so that it can be clicked.</summary>
-    Private Shared Sub ShowPageOf(control As Control)
-        Dim page As Control = control
-        Do Until TypeOf page Is TabPage
-            page = page.Parent
-        Loop
-        CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
-        Pump()
-    End Sub
-
-    ''' <summary>
-    ''' Runs the answer on the UI thread as soon as a form of the given type is shown (also while a
-    ''' modal dialog of the program waits), once.
-    ''' </summary>
-    Private Shared Sub WhenShown(Of T As Form)(answer As Action(Of T))
-        WhenShown(Function(f) TypeOf f Is T, Sub(f) answer(DirectCast(f, T)))
-    End Sub
-
-    Private Shared Sub WhenShown(isWanted As Func(Of Form, Boolean), answer As Action(Of Form))
-        Dim poll As New Timer With {.Interval = 50}
-        AddHandler poll.Tick,
-            Sub()
-                Dim shown As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso isWanted(f))
-                If shown Is Nothing Then Exit Sub
-                poll.Stop()
-                poll.Dispose()
-                answer(shown)
-            End Sub
-        poll.Start()
-    End Sub
-
-    ''' <summary>Presses the button of the next message box whose text (without "&amp;") is given.</summary>
-    Private Shared Sub WhenMessageBox(buttonText As String)
-        WhenShown(Function(f) f.GetType().Name = "MessageBoxForm", Sub(box) ClickButton(box, buttonText))
-    End Sub
-
     Private Shared Sub ClickButton(box As Form, buttonText As String)
         FindControls(Of Button)(box).First(Function(b) b.Text.Replace("&", "") = buttonText).PerformClick()
     End Sub
-
-    Private Shared Function FindControls(Of T As Control)(parent As Control) As IEnumerable(Of T)
-        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) If(TypeOf c Is T, {DirectCast(c, T)}, {}).Concat(FindControls(Of T)(c)))
-    End Function
 
 #End Region
 

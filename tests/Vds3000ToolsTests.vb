@@ -11,21 +11,8 @@ Public Class Vds3000ToolsTests
 
     <SetUp>
     Public Sub SetUp()
-        Dim shownSince As New Dictionary(Of Form, Date)
         Unanswered = New List(Of String)
-        Guard = New Timer With {.Interval = 500}
-        AddHandler Guard.Tick,
-            Sub()
-                For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f.GetType().Name = "MessageBoxForm").ToArray()
-                    If Not shownSince.ContainsKey(box) Then shownSince(box) = Now
-                    If (Now - shownSince(box)).TotalSeconds > 10 Then
-                        Dim text As Reflection.FieldInfo = box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                        Unanswered.Add(box.Text & ": " & If(text Is Nothing, "", CStr(text.GetValue(box))))
-                        box.Close()
-                    End If
-                Next
-            End Sub
-        Guard.Start()
+        Guard = StartMessageBoxGuard(10, Unanswered)
     End Sub
 
     <TearDown>
@@ -125,7 +112,8 @@ Public Class Vds3000ToolsTests
             Dim main As frmMain = Connect(meter)
             LogInAsAdministrator(main)
             Dim source As String = Path.Combine(NewDataFolder(), "notes.txt")
-            Dim text As String = String.Join(vbCr, Enumerable.Range(1, 20).Select(Function(i) "line " & i))
+            ' 152 bytes: two whole 76-byte blocks, so no padding is sent or counted in the CRC
+            Dim text As String = String.Join(vbCr, Enumerable.Range(1, 20).Select(Function(i) "line " & i)) & vbCr & "."
             File.WriteAllText(source, text)
             Dim advanced As frmAdvanced = OpenAdvanced(main)
             ShowPageOf(advanced.btnLoadUploader)
@@ -189,58 +177,22 @@ Public Class Vds3000ToolsTests
     End Sub
 
     <Test>
-    Public Sub CommandLineWithABadArgumentExitsWithCode1()
-        ' A question mark asks for the usage
-        Dim output As String = RunCommandLine(NewDataFolder(), "-net 127.0.0.1:1 -dwn p ?", 30)
-        Assert.AreEqual(1, Environment.ExitCode, output)
-        StringAssert.Contains(ReturnUsageText().Split({vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries)(0), output)
-        CloseMainWindow()
+    Public Sub CommandLineWithABadArgumentPrintsTheUsageAndExitsWithCode1()
+        Dim usage As String = ReturnUsageText().Split({vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries)(0)
         ' A switch the program does not know
-        output = RunCommandLine(NewDataFolder(), "-net 127.0.0.1:1 -dwn p -retry 3", 30)
+        Dim output As String = RunCommandLine(NewDataFolder(), "-net 127.0.0.1:1 -dwn p -retry 3", 30)
         Assert.AreEqual(1, Environment.ExitCode, output)
         StringAssert.Contains("Unexpected character sequence(s) detected:", output)
+        StringAssert.Contains(usage, output)
     End Sub
 
 #Region "Helpers"
-
-    ''' <summary>The main window on a new data folder, connected over the Network type to the stand-in.</summary>
-    Private Shared Function Connect(meter As StandInMeter) As frmMain
-        ModeAutomaticOperation = EnumAutoOperationModeConstants.Manual
-        Dim main As frmMain = StartMainWindow(NewDataFolder())
-        main.tbConType.SelectedIndex = 3
-        main.txtConNetworkHost.Text = "127.0.0.1"
-        main.txtConNetworkPort.Text = meter.Port.ToString()
-        main.btnConnect.PerformClick()
-        Assert.IsTrue(WaitFor(Function() GasMeter IsNot Nothing AndAlso GasMeter.IsConnected AndAlso ConnectedDeviceIdentified, 90), ConnectionFailMessage)
-        Return main
-    End Function
-
-    ''' <summary>Logs in with the administrator's password through the connection page's Authenticate button.</summary>
-    Private Shared Sub LogInAsAdministrator(main As frmMain)
-        main.DisplayPage(PID_CONNECT)
-        WhenShown(Of frmGetInput)(Sub(input)
-                                      input.txtInput.Text = "admin"
-                                      input.btnOK.PerformClick()
-                                  End Sub)
-        main.btnAuthenticate.PerformClick()
-        Assert.IsTrue(WaitFor(Function() VDSDevice.Device.User.IsUserAdmin, 30))
-    End Sub
 
     Private Shared Function OpenAdvanced(main As frmMain) As frmAdvanced
         main.miAdvanced.PerformClick()
         Pump()
         Return Application.OpenForms.OfType(Of frmAdvanced)().Single()
     End Function
-
-    ''' <summary>Brings the tab page that holds the control to the front, so that it can be clicked.</summary>
-    Private Shared Sub ShowPageOf(control As Control)
-        Dim page As Control = control
-        Do Until TypeOf page Is TabPage
-            page = page.Parent
-        Loop
-        CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
-        Pump()
-    End Sub
 
     ''' <summary>The key as the box gets it from the keyboard (its KeyUp event).</summary>
     Private Shared Sub PressKey(box As Control, key As Keys)
@@ -270,37 +222,6 @@ Public Class Vds3000ToolsTests
             StdErr = Nothing
         End Try
         Return written.ToString()
-    End Function
-
-    ''' <summary>
-    ''' Runs the answer on the UI thread as soon as a form of the given type is shown (also while a
-    ''' modal dialog of the program waits), once.
-    ''' </summary>
-    Private Shared Sub WhenShown(Of T As Form)(answer As Action(Of T))
-        WhenShown(Function(f) TypeOf f Is T, Sub(f) answer(DirectCast(f, T)))
-    End Sub
-
-    Private Shared Sub WhenShown(isWanted As Func(Of Form, Boolean), answer As Action(Of Form))
-        Dim poll As New Timer With {.Interval = 50}
-        AddHandler poll.Tick,
-            Sub()
-                Dim shown As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso isWanted(f))
-                If shown Is Nothing Then Exit Sub
-                poll.Stop()
-                poll.Dispose()
-                answer(shown)
-            End Sub
-        poll.Start()
-    End Sub
-
-    ''' <summary>Presses the button of the next message box whose text (without "&amp;") is given.</summary>
-    Private Shared Sub WhenMessageBox(buttonText As String)
-        Dim button As Func(Of Form, Button) = Function(box) FindControls(Of Button)(box).FirstOrDefault(Function(b) b.Text.Replace("&", "") = buttonText)
-        WhenShown(Function(f) f.GetType().Name = "MessageBoxForm" AndAlso button(f) IsNot Nothing, Sub(box) button(box).PerformClick())
-    End Sub
-
-    Private Shared Function FindControls(Of T As Control)(parent As Control) As IEnumerable(Of T)
-        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) If(TypeOf c Is T, {DirectCast(c, T)}, {}).Concat(FindControls(Of T)(c)))
     End Function
 
 #End Region

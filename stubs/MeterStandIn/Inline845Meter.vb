@@ -71,35 +71,11 @@ Public Class Inline845Meter
     ''' first connection and keeps its state for later ones; a password counts per connection.
     ''' </summary>
     Public Shared Sub Serve(ByVal client As System.Net.Sockets.TcpClient, ByVal dataFile As String)
-        Dim stream As System.Net.Sockets.NetworkStream = client.GetStream()
-        Dim received As New List(Of Byte)
-        Dim chunk(1023) As Byte
-        Dim count As Integer
-        Dim reply() As Byte = Nothing
-
         SyncLock MeterLock
             If Meter Is Nothing Then Meter = New Inline845Meter(dataFile)
             Meter.Authorised = False
         End SyncLock
-
-        Try
-            Do
-                count = stream.Read(chunk, 0, chunk.Length)
-                If count <= 0 Then Exit Do
-                For i As Integer = 0 To count - 1
-                    received.Add(chunk(i))
-                Next
-                SyncLock MeterLock
-                    Do While Meter.TakeRequest(received, reply)
-                        If reply IsNot Nothing Then stream.Write(reply, 0, reply.Length)
-                    Loop
-                End SyncLock
-            Loop
-        Catch ex As IO.IOException
-            ' The client dropped the connection.
-        Finally
-            client.Close()
-        End Try
+        ServeFrames(client, MeterLock, AddressOf Meter.TakeRequest)
     End Sub
 
     Private Sub New(ByVal dataFile As String)

@@ -41,4 +41,38 @@ Module Program
         End Select
     End Sub
 
+    ''' <summary>Takes one whole request from the bytes received, if they hold one, and gives its reply (Nothing for none).</summary>
+    Public Delegate Function TakeRequestHandler(ByVal received As List(Of Byte), ByRef reply() As Byte) As Boolean
+
+    ''' <summary>
+    ''' Serves one connection of a meter that answers framed requests until the client closes it;
+    ''' the meter's lock keeps each request to itself.
+    ''' </summary>
+    Public Sub ServeFrames(ByVal client As TcpClient, ByVal meterLock As Object, ByVal takeRequest As TakeRequestHandler)
+        Dim stream As NetworkStream = client.GetStream()
+        Dim received As New List(Of Byte)
+        Dim chunk(1023) As Byte
+        Dim count As Integer
+        Dim reply() As Byte = Nothing
+
+        Try
+            Do
+                count = stream.Read(chunk, 0, chunk.Length)
+                If count <= 0 Then Exit Do
+                For i As Integer = 0 To count - 1
+                    received.Add(chunk(i))
+                Next
+                SyncLock meterLock
+                    Do While takeRequest(received, reply)
+                        If reply IsNot Nothing Then stream.Write(reply, 0, reply.Length)
+                    Loop
+                End SyncLock
+            Loop
+        Catch ex As IO.IOException
+            ' The client dropped the connection.
+        Finally
+            client.Close()
+        End Try
+    End Sub
+
 End Module
