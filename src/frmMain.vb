@@ -244,6 +244,19 @@ Public Class frmMain
         lbDownloadResult.Visible = Message <> ""
     End Sub
 
+    ''' <summary>
+    ''' Adds an entry's row to the Inline configuration list: its title, its value still to be
+    ''' read, and blank units and fixed/auto columns.
+    ''' </summary>
+    Public Function AddInlineConfigRow(ByVal Title As String) As ListViewItem
+        Dim Row As ListViewItem = lvInlineConfig.Items.Add(Title)
+        Row.UseItemStyleForSubItems = False
+        Row.SubItems.Add("pending read...").ForeColor = SystemColors.GrayText
+        Row.SubItems.Add("")
+        Row.SubItems.Add("")
+        Return Row
+    End Function
+
     Public Sub RefreshDownloadAllLabelMessage()
         lbDownloadAllMessage.Text = "Downloads the profile data since " & Format(dateDownProfSince.Value, "dd/MM/yyyy") &
                                     " and the event log since " & Format(dateDownLogSince.Value, "dd/MM/yyyy") &
@@ -795,7 +808,7 @@ Public Class frmMain
         End If
     End Sub
 
-    Private Sub btnCalStartQuick_Click(sender As Object, e As EventArgs) Handles btnCalStartQuick.Click
+    Private Sub btnCalStartQuick_Click(sender As Object, e As EventArgs) Handles btnCalStartQuick.Click, miTwoPointCalib.Click
         frmTwoPointCalib.ShowDialog(Me)
     End Sub
 
@@ -932,7 +945,7 @@ Public Class frmMain
         End If
     End Sub
 
-    Private Sub btnConfGenSyncTime_Click(sender As Object, e As EventArgs) Handles btnConfGenSyncTime.Click
+    Private Sub btnConfGenSyncTime_Click(sender As Object, e As EventArgs) Handles btnConfGenSyncTime.Click, miSyncDeviceTime.Click
         frmSyncDeviceTime.SyncDeviceTime(1, True)
     End Sub
 
@@ -1009,7 +1022,7 @@ Public Class frmMain
         SaveConfigModemPage()
     End Sub
 
-    Private Sub btnModemTestEmailSMS_Click(sender As Object, e As EventArgs) Handles btnModemTestEmailSMS.Click
+    Private Sub btnModemTestEmailSMS_Click(sender As Object, e As EventArgs) Handles btnModemTestEmailSMS.Click, miTestEmailSMS.Click
         frmTestEmailSMS.GetTestResults(txtConfModSMSList.Text, txtConfModEmailListAlarms.Text, lbTestResultSMS, lbTestResultEmail)
     End Sub
 
@@ -1085,11 +1098,11 @@ Public Class frmMain
         HandleScheduledTaskSelectionChange(False)
     End Sub
 
-    Private Sub btnManageDevices_Click(sender As Object, e As EventArgs) Handles btnManageDevices.Click
+    Private Sub btnManageDevices_Click(sender As Object, e As EventArgs) Handles btnManageDevices.Click, miDevicesSummary.Click
         frmDevicesSummary.ShowDialog(Me)
     End Sub
 
-    Private Sub btnManageScheduler_Click(sender As Object, e As EventArgs) Handles btnManageScheduler.Click
+    Private Sub btnManageScheduler_Click(sender As Object, e As EventArgs) Handles btnManageScheduler.Click, miSchedule.Click
         frmSchedule.ShowDialog(Me)
     End Sub
 
@@ -1105,26 +1118,6 @@ Public Class frmMain
         miDevicesSummary.Enabled = btnManageDevices.Enabled
         miSchedule.Enabled = btnManageScheduler.Enabled
         miTuneInline845.Enabled = Inline845 IsNot Nothing
-    End Sub
-
-    Private Sub miDevicesSummary_Click(sender As Object, e As EventArgs) Handles miDevicesSummary.Click
-        btnManageDevices_Click(sender, e)
-    End Sub
-
-    Private Sub miSchedule_Click(sender As Object, e As EventArgs) Handles miSchedule.Click
-        btnManageScheduler_Click(sender, e)
-    End Sub
-
-    Private Sub miTwoPointCalib_Click(sender As Object, e As EventArgs) Handles miTwoPointCalib.Click
-        frmTwoPointCalib.ShowDialog(Me)
-    End Sub
-
-    Private Sub miSyncDeviceTime_Click(sender As Object, e As EventArgs) Handles miSyncDeviceTime.Click
-        frmSyncDeviceTime.SyncDeviceTime(1, True)
-    End Sub
-
-    Private Sub miTestEmailSMS_Click(sender As Object, e As EventArgs) Handles miTestEmailSMS.Click
-        btnModemTestEmailSMS_Click(sender, e)
     End Sub
 
     Private Sub miTestModem_Click(sender As Object, e As EventArgs) Handles miTestModem.Click

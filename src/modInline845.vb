@@ -273,9 +273,8 @@ Module modInline845
                                   {"Pressure full scale", CMD845.C_RPFS, CMD845.C_SPFS}, {"Specific gravity", CMD845.C_RSG, CMD845.C_SSG},
                                   {"Base pressure", CMD845.C_RBPRS, CMD845.C_SBPRS}, {"Base temperature", CMD845.C_RBTMP, CMD845.C_SBTMP},
                                   {"Gauge pressure offset", CMD845.C_RGOFF, CMD845.C_SGOFF}}
-        Dim ListView As ListView = frmMain.lvInlineConfig
 
-        ListView.Items.Clear()
+        frmMain.lvInlineConfig.Items.Clear()
         ReDim ConfigurationInline845.Entries(Table.GetLength(0) - 1)
         For Index As Integer = 0 To Table.GetLength(0) - 1
             With ConfigurationInline845.Entries(Index)
@@ -283,11 +282,7 @@ Module modInline845
                 .CommandsRead = {CType(Table(Index, 1), CMD845)}
                 .CommandsWrite = {CType(Table(Index, 2), CMD845)}
                 .Supported = True
-                .lvItem = ListView.Items.Add(.Title)
-                .lvItem.UseItemStyleForSubItems = False
-                .lvItem.SubItems.Add("pending read...").ForeColor = SystemColors.GrayText
-                .lvItem.SubItems.Add("")
-                .lvItem.SubItems.Add("")
+                .lvItem = frmMain.AddInlineConfigRow(.Title)
                 HandleControlPopulationQueue(.lvItem.SubItems(1), Inline845.ReturnTextValueProvider(.CommandsRead(0), False, PID_CONFIGURATION))
                 HandleControlPopulationQueue(.lvItem.SubItems(2), Inline845.ReturnTextValueProvider(.CommandsRead(0), True, PID_CONFIGURATION))
             End With

@@ -676,9 +676,8 @@ Module modInline846
                                   {"Fixed pressure", &H4095US}, {"Fixed auxilliary pressure", &H4099US}, {"Fixed temperature", &H4096US}, {"Fixed case temperature", &H4097US},
                                   {"Fixed FPV", &H4098US}, {"Base temperature", &H4054US}, {"Base pressure", &H4053US}, {"Gauge offset (zone pressure)", &H4055US},
                                   {"Pressure units", &H4060US}, {"Temperature units", &H4061US}, {"Volumetric units", &H4062US}, {"Vol Scale Factor", &H4063US}, {"FPV Type", &H4023US}}
-        Dim ListView As ListView = frmMain.lvInlineConfig
 
-        ListView.Items.Clear()
+        frmMain.lvInlineConfig.Items.Clear()
         ReDim ConfigurationInline846.Entries(Table.GetLength(0) - 1)
         For Index As Integer = 0 To Table.GetLength(0) - 1
             With ConfigurationInline846.Entries(Index)
@@ -688,11 +687,7 @@ Module modInline846
                 .ValueText = ""
                 .ErrorMessage = ""
                 .Supported = True
-                .lvItem = ListView.Items.Add(.Title)
-                .lvItem.UseItemStyleForSubItems = False
-                .lvItem.SubItems.Add("pending read...").ForeColor = SystemColors.GrayText
-                .lvItem.SubItems.Add("")
-                .lvItem.SubItems.Add("")
+                .lvItem = frmMain.AddInlineConfigRow(.Title)
             End With
             Inline846.TaskScheduler.RegisterTask(TASK_POPULATE_CONFIG_ENTRY, Index)
         Next

@@ -21,12 +21,7 @@ Public Class ReportTests
     <Test>
     Public Sub DownloadedProfileIsCombinedToTheIntervalAndWrittenThroughTheTemplate()
         Using meter As New StandInMeter("vds3000")
-            Dim main As frmMain = StartMainWindow(NewDataFolder())
-            main.tbConType.SelectedIndex = 3
-            main.txtConNetworkHost.Text = "127.0.0.1"
-            main.txtConNetworkPort.Text = meter.Port.ToString()
-            main.btnConnect.PerformClick()
-            Assert.IsTrue(WaitFor(Function() GasMeter IsNot Nothing AndAlso GasMeter.IsConnected AndAlso ConnectedDeviceIdentified, 90), ConnectionFailMessage)
+            Dim main As frmMain = Connect(meter)
 
             ' The user picks the hourly report interval on the download page (15-minute records)
             main.DisplayPage(PID_DOWNLOAD)
