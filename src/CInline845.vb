@@ -863,7 +863,12 @@ Public Class CInline845
         For i As Integer = 1 To Commands.Length - 1
             Data(i - 1) = Commands(i)
         Next
-        PackValue(Data, Commands.Length - 1, CDbl(Value), Commands(0))
+        Try
+            PackValue(Data, Commands.Length - 1, CDbl(Value), Commands(0))
+        Catch ex As Exception
+            ErrorMessage = "Failed to convert value '" & CStr(Value) & "' to signed 32-bit integer"
+            Return False
+        End Try
 
         Return SendWriteCommand(Commands(0), Data, ErrorMessage)
 

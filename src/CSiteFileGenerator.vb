@@ -222,7 +222,7 @@ Public Class CSiteFileGenerator
                                     FileContents = "|COMMOD:" & ComModem & "|MODEMNUM:" & .HostName & "|COMCHN:3|PWD:" & .Password & "|DATEPROFILE:" & DateProfile_String & "|PROFINT:-2|"
                                     File.WriteAllText(DeviceFIle, Replace(FileContents, "|", Chr(1)), AscEncoding)
                                 Else
-                                    FileContents = "|COMCHN:3|PWD:" & .Password & "|DATEPROFILE:" & DateProfile_String & "|PROFINT:-2|NETHOST:" & .HostName & "|NETPORT:10000|"
+                                    FileContents = "|COMCHN:4|PWD:" & .Password & "|DATEPROFILE:" & DateProfile_String & "|PROFINT:-2|NETHOST:" & .HostName & "|NETPORT:10000|"
                                     File.WriteAllText(DeviceFIle, Replace(FileContents, "|", Chr(1)), AscEncoding)
                                 End If
                             Catch ex As Exception

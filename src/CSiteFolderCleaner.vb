@@ -1884,7 +1884,7 @@ Public Class CSiteFolderCleaner
 
 	End Sub
 
-	Public Function ScanSiteFolder(Optional ErrorMessage As String = "") As Boolean
+	Public Function ScanSiteFolder(Optional ByRef ErrorMessage As String = "") As Boolean
 		'----------------------------------------------------------------------------'
 		'--- Runs the site cleaning tasks on the site folder
 		'----------------------------------------------------------------------------'

@@ -197,6 +197,7 @@ Partial Public Class CVDS3000
         Dim intCode As Integer
         Dim index As Integer
         Dim boolInvalidFilenameFormat As Boolean = False
+        Dim boolSaved As Boolean = False
         Dim OriginalStatus As String = StatusCommand
 
         For index = 0 To strNames.Length - 1
@@ -215,12 +216,12 @@ Partial Public Class CVDS3000
         StatusCommand = "Saving batch file data..."
         ' Nothing is written to disk when no batch file could be read.
         If arrFiles.Length > 0 Then
-            Call SaveToDisk(Path, Strings.Join(arrFiles, INPUT_SEPARATOR), "")
+            boolSaved = SaveToDisk(Path, Strings.Join(arrFiles, INPUT_SEPARATOR), "")
         End If
         ' Puts back the status that was shown before the batch file reads started.
         StatusCommand = OriginalStatus
 
-        Return boolInvalidFilenameFormat
+        Return boolSaved
 
     End Function
 

@@ -20,11 +20,11 @@ Public Class clsDeviceFilesNodeManager
         Public Filename As String
 
         ''' <summary>
-        ''' Backslashes become DelimiterPath so sorting and prefix matching see folder boundaries as
-        ''' that character.
+        ''' Backslashes and the system's separator become DelimiterPath so sorting and prefix matching
+        ''' see folder boundaries as that character.
         ''' </summary>
         Public Sub New(ByVal PathFile As String, ByVal DelimiterPath As String)
-            PathFolder = Path.GetDirectoryName(PathFile).Replace("\", DelimiterPath)
+            PathFolder = Path.GetDirectoryName(PathFile).Replace("\", DelimiterPath).Replace(Path.DirectorySeparatorChar, DelimiterPath)
             Filename = Path.GetFileName(PathFile)
         End Sub
 

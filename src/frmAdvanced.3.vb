@@ -325,9 +325,9 @@ Partial Public Class frmAdvanced
                 contents = contents.Replace(vbCr, "\r").Replace(vbLf, "\n")
                 lvi = New ListViewItem(curr)
                 lvi.SubItems.Add(contents)
+                Me.lvFiles.Items.Add(lvi)
                 ' Every added item is selected, so the selection grows as files load.
                 lvi.Selected = True
-                Me.lvFiles.Items.Add(lvi)
                 Me.lvFiles.Refresh()
             End If
         Next

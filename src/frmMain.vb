@@ -1121,6 +1121,13 @@ Public Class frmMain
     End Sub
 
     Private Sub miTestModem_Click(sender As Object, e As EventArgs) Handles miTestModem.Click
+        Dim PortNames() As String = IO.Ports.SerialPort.GetPortNames
+
+        Array.Sort(PortNames)
+        For Each Modems As ComboBox In {frmTestModem.cbSrcModems, frmTestModem.cbDestModems}
+            Modems.Items.Clear()
+            Modems.Items.AddRange(PortNames)
+        Next
         frmTestModem.ShowDialog(Me)
     End Sub
 

@@ -293,6 +293,7 @@ Partial Module modGlobal
     Public Sub ProcessNextScheduledAutomaticOperation()
 
         Dim Operation As AutoOperationConstants
+        Dim ErrorMessage As String = ""
         'process the next automatic operation to execute on 
         'the basis that the first item in the array is to be carried out next
         If AutomaticOperationRunning = True Then Exit Sub
@@ -320,7 +321,11 @@ Partial Module modGlobal
             ' is taken until it is reset. ClearAutomaticOperationsSchedule is one place that
             ' resets it.
             AutomaticOperationRunning = True
-            AutoExecuteOperation(Operation, "", "")
+            ' A failure ends a command-line run at once, unless the operation has queued its own exit.
+            If Not AutoExecuteOperation(Operation, "", ErrorMessage) And ModeAutomaticOperation = EnumAutoOperationModeConstants.AutoCommandLine _
+                And Not AutomaticOperationsSchedule.Any(Function(Entry) Entry.Operation = AutoOperationConstants.APPLICATION_EXIT) Then
+                AutoExitApplication(ErrorMessage, 1)
+            End If
 
         Else 'no more scheduled activities to process
         End If

@@ -597,7 +597,7 @@ Partial Module modGlobal
                             ' Shown run time is the stored runtime plus the seconds since
                             ' connecting. For example, 3600 stored plus 90 s connected shows
                             ' "01:01:30". Nothing is updated while the stored runtime is 0.
-                            Dim runTime As Long = (Now.Ticks - VDSDevice.Device.ConnectTime.Ticks) \ TimeSpan.TicksPerSecond
+                            Dim runTime As Long = (Now.Ticks - VDSDevice.ConnectTimePC.Ticks) \ TimeSpan.TicksPerSecond
                             .lbDevRunTime.Text = SecondsToTimeString(modSettings.VDSSettings.Device.Runtime + CInt(runTime))
                         End If
                     End If

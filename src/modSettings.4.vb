@@ -163,7 +163,7 @@ Partial Module modSettings
             Resp = VDSDevice.SetUserPermissions(UserData, True) _
             Else Resp = VDSDevice.SetUserPermissions(UserData, False)
 
-        If frmMain.cbConfAccUsers.SelectedIndex > 0 Then
+        If frmMain.cbConfAccUsers.SelectedIndex > 0 And Resp = 1 Then
             ' Storing the saved password lets the next save with the same text pass False.
             frmMain.txtConfAccPass1.Tag = UserData.Password
             VDSDevice.ReloadApplication(VDSApplications.SYSTEM, False)

@@ -191,6 +191,12 @@ Public Class InlineTests
         Answers.Enqueue("101.45")
         DoubleClickRow(main.lvInlineConfig, rows("Base pressure"))
         Assert.IsTrue(WaitFor(Function() rows("Base pressure").SubItems(1).Text = "101.45", 20), rows("Base pressure").SubItems(1).Text & " " & String.Join("; ", Dialogs))
+
+        ' A value that is not a number is refused with a message, and the old value stays
+        Answers.Enqueue("0.6x")
+        DoubleClickRow(main.lvInlineConfig, rows("Base pressure"))
+        Assert.IsTrue(WaitFor(Function() Dialogs.Contains("Failed to set Base pressure: Failed to convert value '0.6x' to signed 32-bit integer"), 20), String.Join("; ", Dialogs))
+        Assert.AreEqual("101.45", rows("Base pressure").SubItems(1).Text)
     End Sub
 
 #End Region

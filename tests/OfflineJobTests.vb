@@ -114,6 +114,11 @@ Public Class OfflineJobTests
 
         Assert.IsFalse(Directory.Exists(Path.Combine(folder, "Sites", "Client", "VIC", "SITE2")))
         Assert.IsTrue(File.Exists(Path.Combine(deviceFolder, "VC12345.dev.bak")))
+
+        ' A site folder that does not exist is reported in the window
+        advanced.txtPathSiteFolder.Text = Path.Combine(folder, "Elsewhere")
+        advanced.btnGoCleanSiteFolder.PerformClick()
+        StringAssert.StartsWith("Site folder not found: ", advanced.txtMessageCleanSiteFolder.Text)
     End Sub
 
     <Test>

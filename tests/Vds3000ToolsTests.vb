@@ -73,13 +73,13 @@ Public Class Vds3000ToolsTests
             LogInAsAdministrator(main)
             Dim advanced As frmAdvanced = OpenAdvanced(main)
             ShowPageOf(advanced.lvFiles)
-            ' The list reads every file of the meter; a few are enough here
+            ' The list reads every file of the meter; more than 17 (where Mono's list once stopped) are enough here
             Dim cancel As New Timer With {.Interval = 50}
-            AddHandler cancel.Tick, Sub() If advanced.lvFiles.Items.Count >= 4 Then cancel.Stop() : advanced.btnCancel.PerformClick()
+            AddHandler cancel.Tick, Sub() If advanced.lvFiles.Items.Count >= 18 Then cancel.Stop() : advanced.btnCancel.PerformClick()
             cancel.Start()
             advanced.btnRefresh.PerformClick()
             cancel.Dispose()
-            Assert.GreaterOrEqual(advanced.lvFiles.Items.Count, 4)
+            Assert.GreaterOrEqual(advanced.lvFiles.Items.Count, 18)
             Dim item As ListViewItem = advanced.lvFiles.Items(3)
             Dim name As String = item.Text, backup As String = item.SubItems(1).Text.Replace("\r", vbCr).Replace("\n", vbLf)
 
@@ -97,8 +97,14 @@ Public Class Vds3000ToolsTests
             Dim advanced As frmAdvanced = OpenAdvanced(Connect(meter))
             ShowPageOf(advanced.btnSaveBatchFiles)
             WhenMessageBox("Yes")
-            WhenMessageBox("OK")
+            Dim message As String = Nothing
+            WhenShown(Function(f) IsMessageBox(f) AndAlso Not MessageText(f).StartsWith("Are you sure"),
+                      Sub(box)
+                          message = MessageText(box)
+                          FindControls(Of Button)(box).First().PerformClick()
+                      End Sub)
             advanced.btnSaveBatchFiles.PerformClick()
+            Assert.AreEqual("Batch files successfully saved to:" & vbNewLine & PathBatchFiles, message)
             Assert.IsTrue(File.Exists(PathBatchFiles))
             Dim lines() As String = File.ReadAllLines(PathBatchFiles, Text.Encoding.GetEncoding(1252))
             Assert.AreEqual(12, lines.Length)
@@ -184,6 +190,11 @@ Public Class Vds3000ToolsTests
         Assert.AreEqual(1, Environment.ExitCode, output)
         StringAssert.Contains("Unexpected character sequence(s) detected:", output)
         StringAssert.Contains(usage, output)
+
+        ' A device that no site file knows: the run ends at once, without waiting for the watchdog
+        output = RunCommandLine(NewDataFolder(), "-sn999 -dwn p1", 30)
+        Assert.AreEqual(1, Environment.ExitCode, output)
+        StringAssert.Contains("No modem number, or network host & port, could be established for device: 999", output)
     End Sub
 
 #Region "Helpers"
