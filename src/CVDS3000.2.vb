@@ -207,6 +207,8 @@ Partial Public Class CVDS3000
                                                     SetError("Password not recognised. Please check password and try again. Passwords are case sensitive.", "0x300")
                                                     AuthPassword = ""
                                                     intLoginFailCount = 0
+                                                    ' An automatic run (command line or scheduler) ends on the refused password
+                                                    If ModeAutomaticOperation <> EnumAutoOperationModeConstants.Manual Then ScheduleAutomaticOperation(AutoOperationConstants.PASSWORD_INVALID)
                                                 End If
                                             Else
                                                 intLoginFailCount += 1

@@ -303,7 +303,7 @@ Partial Public Class frmAdvanced
         Dim contents As String
         Dim lvi As ListViewItem
 
-        For i = 0 To ls.Length - 2
+        For i = 0 To ls.Length - 1
             If IsFileExplorerCancelled Then Exit For
             curr = ls(i)
             If curr.Length > 0 Then

@@ -179,6 +179,14 @@ Public Class Vds3000ToolsTests
             Dim saved() As String = Directory.GetFiles(Path.Combine(folder, "Sites"), "*.*", SearchOption.AllDirectories)
             Assert.IsTrue(saved.Any(Function(f) f.Contains("VC12345") AndAlso f.EndsWith(EXT_PROFILE)), String.Join(", ", saved))
             Assert.IsTrue(saved.Any(Function(f) f.Contains("VC12345") AndAlso f.EndsWith(EXT_EVENTLOG)), String.Join(", ", saved))
+
+            ' A password the meter refuses ends the run before any download
+            folder = NewDataFolder()
+            output = RunCommandLine(folder, "-net 127.0.0.1:" & meter.Port & " -pwd wrongpw -dwn p1 e2", 120)
+            Assert.AreEqual(1, Environment.ExitCode, output)
+            StringAssert.Contains("Password invalid", output)
+            saved = Directory.GetFiles(folder, "*.*", SearchOption.AllDirectories)
+            Assert.IsFalse(saved.Any(Function(f) f.EndsWith(EXT_PROFILE) OrElse f.EndsWith(EXT_EVENTLOG)), String.Join(", ", saved))
         End Using
     End Sub
 
