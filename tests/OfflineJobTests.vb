@@ -188,16 +188,8 @@ Public Class OfflineJobTests
             Function(line) Not line.StartsWith("file #") OrElse {"#001", "#002", "#003", "#005", "#133", "#181"}.Contains(line.Split(" "c)(1))))
         Using meter As New StandInMeter("vds3000", meterFile)
             Dim backup As String = Path.Combine(folder, "VC12345 settings.vdsbk")
-            Dim main As frmMain = StartMain(folder)
-            main.tbConType.SelectedIndex = 3
-            main.txtConNetworkHost.Text = "127.0.0.1"
-            main.txtConNetworkPort.Text = meter.Port.ToString()
-            main.btnConnect.PerformClick()
-            Assert.IsTrue(WaitFor(Function() GasMeter IsNot Nothing AndAlso GasMeter.IsConnected AndAlso ConnectedDeviceIdentified, 90), ConnectionFailMessage)
-            main.DisplayPage(PID_CONNECT)
-            WhenShown(Of frmGetInput)(Sub(input) TypeAndConfirm(input, "admin"))
-            main.btnAuthenticate.PerformClick()
-            Assert.IsTrue(WaitFor(Function() VDSDevice.Device.User.IsUserAdmin, 30))
+            Dim main As frmMain = Connect(meter, StartMain(folder))
+            LogInAsAdministrator(main)
 
             WhenShown(Of frmGetInput)(Sub(input) ChooseAndConfirm(input, "Back up..."))
             WhenFileDialog(backup)

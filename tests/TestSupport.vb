@@ -66,14 +66,19 @@ Public Module TestSupport
         Return main
     End Function
 
-    ''' <summary>Logs in with the administrator's password through the connection page's Authenticate button.</summary>
-    Public Sub LogInAsAdministrator(main As frmMain)
+    ''' <summary>Gives the password to the connection page's Authenticate button.</summary>
+    Public Sub Authenticate(main As frmMain, password As String)
         main.DisplayPage(PID_CONNECT)
         WhenShown(Of frmGetInput)(Sub(input)
-                                      input.txtInput.Text = "admin"
+                                      input.txtInput.Text = password
                                       input.btnOK.PerformClick()
                                   End Sub)
         main.btnAuthenticate.PerformClick()
+    End Sub
+
+    ''' <summary>Logs in with the administrator's password through the connection page's Authenticate button.</summary>
+    Public Sub LogInAsAdministrator(main As frmMain)
+        Authenticate(main, "admin")
         ' The main window takes up the new rights on its next tick
         Assert.IsTrue(WaitFor(Function() VDSDevice.Device.User.IsUserAdmin AndAlso Not GasMeter.PermissionChanged, 30))
     End Sub

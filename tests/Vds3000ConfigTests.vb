@@ -43,12 +43,7 @@ Public Class Vds3000ConfigTests
     Public Sub AWrongPasswordIsRefused()
         Using meter As New StandInMeter("vds3000")
             Dim main As frmMain = Connect(meter)
-            main.DisplayPage(PID_CONNECT)
-            WhenShown(Of frmGetInput)(Sub(input)
-                                          input.txtInput.Text = "guess"
-                                          input.btnOK.PerformClick()
-                                      End Sub)
-            main.btnAuthenticate.PerformClick()
+            Authenticate(main, "guess")
             Assert.IsTrue(WaitFor(Function() Messages.Any(Function(m) m.StartsWith("Password not recognised")), 30), String.Join(" | ", Messages))
             Assert.IsFalse(VDSDevice.Device.User.CanAccessFiles)
             Assert.IsFalse(VDSDevice.Device.User.IsUserAdmin)
