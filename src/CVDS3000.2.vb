@@ -223,7 +223,9 @@ Partial Public Class CVDS3000
                                             ' including FAIL, so the rights always follow whatever
                                             ' Device.User.Username now holds.
                                             LoadPermissions()
+                                            boolAuthenticating = False
                                         Else
+                                            boolAuthenticating = False
                                             ' An empty login reply counts toward a limit only on
                                             ' modem links. The fourth one ends the session; on
                                             ' other channels the loop just continues.

@@ -952,6 +952,7 @@ Abort:  'Loop ends here
             Device.User.Username = ""
             AuthUsername = ""
             SubmitPassword = True
+            boolAuthenticating = True
             AuthPassword = Value
         End Set
     End Property

@@ -389,7 +389,7 @@ Public Class frmMain
             ProcessNextScheduledAutomaticOperation()
 
             With AutoOperationControlVariables
-                If .ScheduleDownloads = EnumAutoOperationControlStates.ReadyToStart AndAlso IsRunningOk() AndAlso ConnectedDeviceIdentified AndAlso Not GasMeter.IsBusy Then
+                If .ScheduleDownloads = EnumAutoOperationControlStates.ReadyToStart AndAlso IsRunningOk() AndAlso ConnectedDeviceIdentified AndAlso Not GasMeter.IsBusy AndAlso Not (VDSDevice IsNot Nothing AndAlso VDSDevice.Authenticating) Then
                     .ScheduleDownloads = EnumAutoOperationControlStates.Completed
                     ScheduleAutomaticOperation(AutoOperationConstants.DOWNLOAD_SCHEDULE_START)
                 End If

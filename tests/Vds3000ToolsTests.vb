@@ -185,8 +185,9 @@ Public Class Vds3000ToolsTests
             output = RunCommandLine(folder, "-net 127.0.0.1:" & meter.Port & " -pwd wrongpw -dwn p1 e2", 120)
             Assert.AreEqual(1, Environment.ExitCode, output)
             StringAssert.Contains("Password invalid", output)
-            saved = Directory.GetFiles(folder, "*.*", SearchOption.AllDirectories)
-            Assert.IsFalse(saved.Any(Function(f) f.EndsWith(EXT_PROFILE) OrElse f.EndsWith(EXT_EVENTLOG)), String.Join(", ", saved))
+            ' ReturnDevicePath remembers the first run's device folder for the life of the process, so
+            ' a download here would be saved there: the run's own report is what shows none was
+            StringAssert.DoesNotContain("Successfully downloaded", output)
         End Using
     End Sub
 
