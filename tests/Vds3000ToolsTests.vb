@@ -186,7 +186,7 @@ Public Class Vds3000ToolsTests
             Assert.AreEqual(1, Environment.ExitCode, output)
             StringAssert.Contains("Password invalid", output)
             ' ReturnDevicePath remembers the first run's device folder for the life of the process, so
-            ' a download here would be saved there: the run's own report is what shows none was
+            ' a download here would be saved there: the run's own report shows that none was made
             StringAssert.DoesNotContain("Successfully downloaded", output)
         End Using
     End Sub
