@@ -196,7 +196,6 @@ Partial Public Class CVDS3000
         Dim strContent As String = ""
         Dim intCode As Integer
         Dim index As Integer
-        Dim boolInvalidFilenameFormat As Boolean = False
         Dim boolSaved As Boolean = False
         Dim OriginalStatus As String = StatusCommand
 
