@@ -272,7 +272,7 @@ Public Class CCalibration
                             AppendText(tmp, "Reference_" & i & "=" & FormatPressure(TestData.RefSensorReadings(i - 1), Data.UnitPressureReference, "", Nothing), True)
                             AppendText(tmp, "Instrument_" & i & "=" & FormatPressure(TestData.DeviceReadings(i - 1), Data.UnitPressureDevice, Data.UnitPressureReference, Nothing), True)
                             AppendText(tmp, "ErrorGauge%_" & i & "=" & IIf(TestData.ErrorValuesGauge(i - 1).ToString = "-9999", "", Format(TestData.ErrorValuesGauge(i - 1), "0.00")), True)
-                            AppendText(tmp, "ErrorAbsolute%_" & i & "=" & IIf(TestData.ErrorValuesAbsolute(i - 1).ToString = "-9999", "", Format(TestData.ErrorValuesAbsolute(i - 1), "0.00")), True)
+                            AppendText(tmp, "ErrorAbsolute%_" & i & "=" & If(TestData.ErrorValuesAbsolute Is Nothing, "", IIf(TestData.ErrorValuesAbsolute(i - 1).ToString = "-9999", "", Format(TestData.ErrorValuesAbsolute(i - 1), "0.00"))), True)
                         Next
                         AppendText(tmp, "", True)
 
@@ -534,20 +534,20 @@ Public Class CCalibration
     Public Function OpenFromFile(ByVal Filename As String) As Integer
         Dim tmp As Integer
         Dim i As Integer
-        On Error Resume Next
+        On Error GoTo ReadFailed
         If File.Exists(Filename) = False Then Return -1
 
         Dim fsF As New FileStream(Filename, FileMode.Open, FileAccess.Read)
         Dim fsB As New BinaryReader(fsF, AscEncoding)
 
-        If fsF.Length = 0 Then Return 0
+        If fsF.Length = 0 Then fsB.Close() : Return 0
 
         fsF.Position = 0
         Dim st As String
         Dim ver As Single
         Dim arr() As String
         With Data
-            If fsB.ReadSingle <> CALFILE_SIGNATURE Then Return -10
+            If fsB.ReadSingle <> CALFILE_SIGNATURE Then fsB.Close() : Return -10
             ver = fsB.ReadSingle
 
             'device info
@@ -764,6 +764,9 @@ Public Class CCalibration
             fsB.Close()
             Return 1
         End With
+ReadFailed:
+        If fsB IsNot Nothing Then fsB.Close()
+        If fsF IsNot Nothing Then fsF.Close()
         Return -2
     End Function
 
