@@ -48,7 +48,10 @@ Public Class CCallBackTimer
         ' from it directly.
         Do While boolEnabled
             If subCallback IsNot Nothing Then
-                subCallback()
+                Try
+                    subCallback()
+                Catch ex As Exception
+                End Try
             Else
                 Me.Enabled = False
             End If
@@ -74,9 +77,10 @@ Public Class CCallBackTimer
                         End Try
                         If thTimerThread IsNot Nothing Then
                             Try
-                                thTimerThread.Start()
                                 boolEnabled = True
+                                thTimerThread.Start()
                             Catch ex As Exception
+                                boolEnabled = False
                             End Try
                         End If
                     End If
