@@ -224,10 +224,20 @@ Public Class CCollapsibleGroupBox
             Return ReturnHeadTailSibling(True)
         End Get
         Set(value As CCollapsibleGroupBox)
-            With ReturnHeadTailSibling(True)
-                ' Puts this section in front of the current head, making it the new head and
+            Dim head As CCollapsibleGroupBox = ReturnHeadTailSibling(True)
+            If value Is head Then Exit Property
+            If value._siblingPrev IsNot Nothing Then
+                ' Takes value out of its current place before it becomes the head.
+                value._siblingPrev._siblingNext = value._siblingNext
+                If value._siblingNext IsNot Nothing Then value._siblingNext._siblingPrev = value._siblingPrev
+                value._siblingPrev.AdjustNextSiblingPosition()
+                value._siblingPrev = Nothing
+                value._siblingNext = Nothing
+            End If
+            With head
+                ' Puts value in front of the current head, making it the new head and
                 ' pushing the old head below it.
-                .SiblingPrev = Me
+                .SiblingPrev = value
             End With
         End Set
     End Property
