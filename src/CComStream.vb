@@ -385,8 +385,8 @@ Public Class CComStream
             Case Channels.ZIGBEE
 
                 Me.InitZigbee()
-                ZigPort.setChannel(Me.zigchannel)
-                If (Me.ZigPort.Open < 1) Then
+                If (Me.ZigPort IsNot Nothing) Then ZigPort.setChannel(Me.zigchannel)
+                If (Me.ZigPort Is Nothing) OrElse (Me.ZigPort.Open < 1) Then
                     Me.ErrorMessage = "Failed to open ZigBee port" '[aof-0508] app friendly messages
                     Me.CurrentChannel = Channels.UNKNOWN
                     Me.DetectEchoedCommandStrings = False
