@@ -117,11 +117,11 @@ Public Class CCommandResponseCache
         End If
         If i > -1 Then
             With CommandResponses(i)
+                ' Add sets Updated only for a new entry or a response that differs from the cached one.
+                .Updated = .Updated Or .Deleted Or .Command Is Nothing Or .Response <> Response
                 .Command = Command
                 .Response = Response
                 .Deleted = False
-                ' Every Add sets Updated, whether or not the response differs from the cached one.
-                .Updated = True
             End With
         End If
     End Function
@@ -169,7 +169,7 @@ Public Class CCommandResponseCache
         Dim i As Integer
         For i = 0 To CommandResponses.Length - 1
             With CommandResponses(i)
-                If .Updated Then
+                If .Updated And Not .Deleted Then
                     AppendText(CommandsUpdated, .Command, True)
                 End If
             End With
@@ -239,6 +239,7 @@ Public Class CCommandResponseCache
                                     Exit For
                                 End If
                             Next
+                            If InStr(TotalText, vbNewLine, CompareMethod.Binary) = 0 Then ParseStateCurrent = ParseStateConstants.CHECK_COMMAND_END
                         Else
                             strParseMessage = "Expected '>' for next command or batch end"
                         End If
