@@ -71,10 +71,13 @@ Public Class CEmulatedModem
     End Sub
 
     '******************************** new com port/adapter **********************************
-    Public Function StartListen(ByVal Port As Integer, ByVal Baud As Integer, Optional ByVal ErrorMessage As String = "") As Boolean
+    Public Function StartListen(ByVal Port As Integer, ByVal Baud As Integer, Optional ByRef ErrorMessage As String = "") As Boolean
         ErrorMessage = ""
 
-        If PortCom IsNot Nothing Then PortCom.Close()
+        If PortCom IsNot Nothing Then
+            PortCom.Close()
+            PortCom = Nothing
+        End If
 
         If PortCom Is Nothing Then
             PortCom = New CComStream("COM" & Port, "", "", "", "", "", 0, "", "")
@@ -196,8 +199,8 @@ Public Class CEmulatedModem
                     'cancel it and reset the +++ counter
                     Debug.Print("Count down cancelled...")
                     Timer_DataModeEscape.Stop()
-                    CounterDataModeEscapeChar = 0
                 End If
+                CounterDataModeEscapeChar = 0
             End If
 
             '------------- transfer data to TCP -------------
@@ -256,6 +259,7 @@ Public Class CEmulatedModem
                     ATResponse = "CONNECT"
                 Else
                     ATResponse = "NO ANSWER"
+                    errorMessage = "Failed to connect via TCP: " & PortTCP.ErrorMessage
                 End If
             ElseIf ATCodeIsolated_Upper = "E0V1" Then 'disable echo and return OK (ATE0 disables echo, ATV1 returns OK)
                 ATResponse = "OK"
