@@ -126,7 +126,11 @@ Public Class CExpression
                     a.Add(newExpr)
                 Case TOKEN_TYPE_EXPRESSION 'the text is a parenthesized expression
                     newExpr = parseExpression(tokenText, operators, errorMessage)
-                    a.Add(newExpr)
+                    If newExpr Is Nothing Then
+                        errorMessage = String.Format("failed to parse expression: {0}", tokenText)
+                    Else
+                        a.Add(newExpr)
+                    End If
                 Case Else
                     errorMessage = String.Format("Unhandled token type [{0}]: {1}", tokenType, tokenText)
             End Select
@@ -151,12 +155,17 @@ Public Class CExpression
             ' becomes ((8-2)-1).
             i2 = 0
             Do While i2 < a.Count
-                If (currentOperator <> "" And a(i2).op = currentOperator) Or (currentOperator = "" And a(i2).isOperator) Then 'we have found an operator that matches the current filter (or at least is a non-nested operator)
+                If (currentOperator <> "" And a(i2).isOperator And opLevel(a(i2).op) = opLevel(currentOperator)) Or (currentOperator = "" And a(i2).isOperator) Then 'we have found an operator that matches the current filter (or at least is a non-nested operator)
                     If currentOperator = op_not Then 'this is a unary operator which negates (NOT).  Applies to the expression to the right of it only.
                         If i2 < a.Count - 1 Then
-                            If Not a(i2 + 1).isOperator OrElse a(i2 + 1).op = op_not Then
+                            If Not a(i2 + 1).isOperator Then
                                 a(i2).expr2 = a(i2 + 1) 'set the expression to the right of the not operator to the expression to the right of the operator
                                 a.RemoveAt(i2 + 1) 'scrunch (it's auto renumbered)
+                                If i2 > 0 AndAlso a(i2 - 1).isOperator AndAlso a(i2 - 1).op = op_not Then
+                                    i2 -= 2 'a not to the left waited for this one; revisit it next
+                                End If
+                            ElseIf a(i2 + 1).op = op_not Then
+                                'the not to the right is bound first; this one is revisited afterwards
                             Else
                                 errorMessage = String.Format("expected expression to right of operator [{0}]", currentOperator)
                             End If
@@ -203,6 +212,20 @@ Public Class CExpression
             End If
         End If
         Return newExpr
+    End Function
+
+    ''' <summary>
+    ''' Operators of equal precedence share a level so one pass groups them left to right.
+    ''' </summary>
+    Private Shared Function opLevel(ByVal opText As String) As String
+        Select Case opText
+            Case "*", "/"
+                Return "*"
+            Case "+", "-"
+                Return "+"
+            Case Else
+                Return opText
+        End Select
     End Function
 
     Public Overrides Function toString() As String
