@@ -171,6 +171,7 @@ Public Class CFormInputManager
                     .Key = Key
                     .PrefixText = PrefixText
                     .PrevValue = ""
+                    .ValueIfFail = ValueIfFail
                     .GroupName = GlobalData.DefaultGroupName    'default is setup as blank
                 End With
                 'Update the cursor
@@ -260,14 +261,15 @@ Public Class CFormInputManager
     End Function
 
     ''' <summary>
-    ''' ValueIfFail survives only when a handler sets Cancel; otherwise whatever the handler left in
-    ''' Value is returned.
+    ''' ValueIfFail survives when a handler sets Cancel or leaves Value as Nothing; otherwise whatever
+    ''' the handler left in Value is returned.
     ''' </summary>
     Public Function ReturnMappedValue(ByVal Key As String, Optional ByVal ValueIfFail As Object = Nothing) As Object
         Dim ValueFromVariable As Object
 
         ValueFromVariable = ValueIfFail
         GetMappedValue(Key, ValueFromVariable)
+        If ValueFromVariable Is Nothing Then ValueFromVariable = ValueIfFail
         Return ValueFromVariable
     End Function
 
