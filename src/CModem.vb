@@ -77,6 +77,7 @@ Public Class CModem
     Private WithEvents ComPort As SerialPort
     Private ForceATCommands As Boolean = False      'Set while modem is being initialized, so that it doesn't listen only
     Private ReceiveBuffer As String
+    Private ReceiveLock As New Object
     Private LastCommand As String
     Private CurrentCommand As String
     Private IsCommandActive As Boolean
@@ -393,6 +394,7 @@ Public Class CModem
             Do While RetryCount < MaxOpenAttempts
 
                 If modGlobal.boolConnectionCancelled Then Exit Do
+                ErrorMessage = ""
 
                 If RetryCount = 0 Then
                     SetStatus("Configuring modem...")
@@ -466,6 +468,7 @@ Public Class CModem
 
         Do
             boolDialError = False
+            boolDialCancelled = False
 
             ' Each attempt starts from a fresh Open, which first calls Close and so hangs up any
             ' earlier session.
@@ -556,8 +559,8 @@ Public Class CModem
                         End If
                     End If
                 End If
-            Loop While WaitConnect
-            'Following only executes when WaitConnect = FALSE
+            Loop While WaitConnect And Not boolDialError
+            'Following only executes when WaitConnect = FALSE or a dial error is set
             If Not (ModemMode = MODEMMODES.Connected) Then
                 Close()
 
@@ -666,7 +669,7 @@ Public Class CModem
         If Not IsConnected Then Return -1
 
         Try
-            ComPort.Write(Bytes, 0, Count)
+            ComPort.Write(Bytes, Offset, Count)
         Catch
             Return -1
         End Try
@@ -695,11 +698,13 @@ Public Class CModem
         'Test to make sure the receive buffer is populated
         'If it is, then return the contents, and then
         'reset it to signal that it has been cleared.
-        If Not ReceiveBuffer Is Nothing Then
-            ' Each piece of received text is returned once, because taking it empties the buffer.
-            ReadExisting = ReceiveBuffer
-            ReceiveBuffer = ""
-        End If
+        SyncLock ReceiveLock
+            If Not ReceiveBuffer Is Nothing Then
+                ' Each piece of received text is returned once, because taking it empties the buffer.
+                ReadExisting = ReceiveBuffer
+                ReceiveBuffer = ""
+            End If
+        End SyncLock
 
     End Function
 
@@ -862,7 +867,9 @@ Public Class CModem
 
             'Allow code to complete before accepting more to help prevent miscodes
             sReceive = ComPort.ReadExisting()
-            ReceiveBuffer &= sReceive
+            SyncLock ReceiveLock
+                ReceiveBuffer &= sReceive
+            End SyncLock
             DebugOut("AT IN: [", sReceive.Replace(vbCr, "").Replace(vbLf, "") & "]" & timespan)
 
         Catch
