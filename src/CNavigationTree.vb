@@ -110,9 +110,10 @@ Public Class CNavigationTree
                 For Each item As String In nodeWithProps.propertyRules.Keys
                     ' Each rule is evaluated and its result applied to the node. The answer is a
                     ' text truth value that isTextValTrue reads.
-                    If InStr("|" & item & "|", "|enabled|visible|", CompareMethod.Text) > -1 Then
+                    If InStr("|enabled|visible|", "|" & item & "|", CompareMethod.Text) > 0 Then
                         Dim expr As CExpression = nodeWithProps.propertyRules.Item(item)
-                        If expr.calculate(textValAnswer, errorMessage, AddressOf evalNavNodeSymbol, AddressOf evalNavNodeExpression) Then
+                        Dim ruleError As String = ""
+                        If expr.calculate(textValAnswer, ruleError, AddressOf evalNavNodeSymbol, AddressOf evalNavNodeExpression) Then
                             Select Case LCase(item)
                                 Case "enabled"
                                     If isTextValTrue(textValAnswer) = False Then
@@ -142,6 +143,8 @@ Public Class CNavigationTree
                                 Case Else
                                     errorMessage = String.Format("unhandled property ({0})", item)
                             End Select
+                        Else
+                            errorMessage = ruleError
                         End If
                     End If
                 Next
