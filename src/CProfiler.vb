@@ -88,7 +88,7 @@ Public Class CProfiler
             If CountSubset = 0 Then CountSubset = 1
 
             If CountSubset < CountPoints Then
-                idxMin = (CountPoints - CountSubset) \ 2 + 1
+                idxMin = (CountPoints - CountSubset + 1) \ 2
                 idxMax = idxMin + CountSubset - 1
                 Array.Sort(Values)
                 For i = idxMin To idxMax
@@ -263,6 +263,9 @@ Public Class CProfiler
                         Format$(avgInterval, TimeFormat),
                         Format$(maxInterval, TimeFormat),
                         description}
+        Else
+            If description = "" And isValidProfilePointID(id) Then description = profilePointDefinitions(id).description
+            Cols = {"?", "?", "?", "???", description}
         End If
 
         Return Cols
