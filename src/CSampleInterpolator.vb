@@ -190,7 +190,13 @@ Public Class CSampleInterpolator
                                 ElseIf type = EnumChannelDataTypes.Interpolation Then
                                     ' Linear interpolation. Example: 10 at 100 and 40 at 160 give
                                     ' 10 + 30 * 20/60 = 20 at 120.
-                                    Sample2NewValueDouble = Sample1ValueDouble + ((Sample2ValueDouble - Sample1ValueDouble) * (timeins1ToNewIns / timeIns1ToIns2))
+                                    If .Channels(i).Samples(IndexNewInstance).HasError Then
+                                        Sample2NewValueDouble = 0.0
+                                        IntervalSamplesValueText = .Channels(i).Samples(IndexNewInstance).ValueText
+                                        IntervalSampleHasErrorValue = True
+                                    Else
+                                        Sample2NewValueDouble = Sample1ValueDouble + ((Sample2ValueDouble - Sample1ValueDouble) * (timeins1ToNewIns / timeIns1ToIns2))
+                                    End If
                                 ElseIf type = EnumChannelDataTypes.Average Then
 
                                 Else  '.Min/.Max/.LastState
@@ -238,7 +244,7 @@ Public Class CSampleInterpolator
     ''' </remarks>
     Public Function GetIntervalSampleValue(ByVal ChannelID As Integer, ByVal IndexTimeInstance1 As Integer, ByVal IndexTimeInstance2 As Integer, _
                                            Optional ByRef ReturnedSampleValueDouble As Double = 0.0, Optional ByRef ReturnedSampleValueText As String = "", _
-                                           Optional ByVal ErrorMessage As String = "", Optional ByRef IntervalHasError As Boolean = False) As Boolean
+                                           Optional ByRef ErrorMessage As String = "", Optional ByRef IntervalHasError As Boolean = False) As Boolean
 
         Dim type As EnumChannelDataTypes
         Dim i As Integer, k As Integer
@@ -248,6 +254,7 @@ Public Class CSampleInterpolator
         ReturnedSampleValueText = ""
         ReturnedSampleValueDouble = 0.0
         IntervalHasError = False
+        ErrorMessage = ""
 
         With GlobalData
             If (IndexTimeInstance1 >= 0) _
@@ -351,7 +358,7 @@ Public Class CSampleInterpolator
                             ' The scan starts with the end sample and goes back to k1+1. The
                             ' sample at k1 is outside the interval.
                             ReturnedSampleValueDouble = .Channels(i).Samples(IndexTimeInstance2).ValueDouble
-                            For k = IndexTimeInstance2 - 1 To IndexTimeInstance1 + 1 Step -1
+                            For k = IndexTimeInstance2 To IndexTimeInstance1 + 1 Step -1
                                 With .Channels(i).Samples(k)
                                     If .HasError Then
                                         ReturnedSampleValueText = .ValueText
@@ -375,7 +382,11 @@ Public Class CSampleInterpolator
                         ' Example prefix: "Time instance index range [3,3]: ".
                         ErrorMessage = "Time instance index range [" & CStr(IndexTimeInstance1) & "," & CStr(IndexTimeInstance2) & "]: " & ErrorMessage
                     End If
+                Else
+                    ErrorMessage = "Channel ID " & CStr(ChannelID) & " not found."
                 End If
+            Else
+                ErrorMessage = "Time instance index range [" & CStr(IndexTimeInstance1) & "," & CStr(IndexTimeInstance2) & "]: invalid index range."
             End If
             Return ErrorMessage.Length = 0
         End With
