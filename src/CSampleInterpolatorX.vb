@@ -213,10 +213,11 @@ Public Class CSampleInterpolatorX
                 Channel = .Channels(IndexChannel)
                 If IndexTimeInstance >= 0 And IndexTimeInstance < Channel.Samples.Count Then
                     Me.GlobalData.Channels(IndexChannel).Samples(IndexTimeInstance) = New StructSampleData(SampleValueDouble, SampleValueText, SampleHasError)
+                    Result = True
                 End If
                 Channel = Nothing
             End If
-            Return True
+            Return Result
         End With
     End Function
     ''' <summary>
@@ -791,6 +792,7 @@ Public Class CSampleInterpolatorX
                     If IndexCounter = IdealIntervals.Length Then
                         IdealInterval = 60 + (Math.Round((MaxLength - 60) / 30, 0)) * 30
                     End If
+                    MaxLength = IdealInterval
                 End If
             End If
             Return MaxLength
