@@ -1054,7 +1054,7 @@ Public Class CSiteFolderCleaner
 		Return Not Cancel And ErrorMessage = ""
 	End Function
 
-	Private Function SavePathsToCache(PathCacheFile As String, Paths() As String, Optional ErrorMessage As String = "") As Boolean
+	Private Function SavePathsToCache(PathCacheFile As String, Paths() As String, Optional ByRef ErrorMessage As String = "") As Boolean
 		'----------------------------------------------------------------------------'
 		'--- Function writes array of filepaths to cache file: PathCacheFile
 		'----------------------------------------------------------------------------'
@@ -1117,7 +1117,7 @@ Public Class CSiteFolderCleaner
 					' of its files sits in a folder whose serial number matches.
 					BoolActiveFilesExistOutsideMIRNTree = False
 					sfdDeviceCurrent = .SiteFilesDevice(i).FirstNode
-					While sfdDeviceCurrent IsNot Nothing And Not BoolActiveFilesExistOutsideMIRNTree
+					While sfdDeviceCurrent IsNot Nothing
 						If Not BoolActiveFilesExistOutsideMIRNTree AndAlso sfdDeviceCurrent.IsWellPlaced Then
 							BoolActiveFilesExistOutsideMIRNTree = True
 						End If
@@ -1307,7 +1307,7 @@ Public Class CSiteFolderCleaner
 
 	End Function
 
-	Public Function GetRelocatedPath(ReplacePathRoot As String, WithPathRoot As String, PathOriginal As String, ByRef PathReplaced As String, Optional ErrorMessage As String = "") As Boolean
+	Public Function GetRelocatedPath(ReplacePathRoot As String, WithPathRoot As String, PathOriginal As String, ByRef PathReplaced As String, Optional ByRef ErrorMessage As String = "") As Boolean
 		'----------------------------------------------------------------------------'
 		'--- Returns PathOriginal with its root ReplacePathRoot replaced by WithPathRoot
 		'----------------------------------------------------------------------------'
@@ -1362,7 +1362,7 @@ Public Class CSiteFolderCleaner
 
 			For Each PathDevFile In PathDeviceFiles
 				' The lookup matches the exact path with a case-sensitive comparison.
-				mr = Array.Find(.SiteFilesDevice, Function(x) StrComp(x.Path, PathDevFile, CompareMethod.Binary) = 0)
+				mr = Me.FindSiteFileDevice(PathDevFile)
 
 				If mr IsNot Nothing Then
 
@@ -1399,6 +1399,18 @@ Public Class CSiteFolderCleaner
 
 		End With
 	End Sub
+
+
+	Private Function FindSiteFileDevice(Path As String) As CSiteFileDevice
+		For Each sfdEntry As CSiteFileDevice In Me.GlobalData.SiteFilesDevice
+			Dim sfdNode As CSiteFileDevice = sfdEntry.FirstNode
+			While sfdNode IsNot Nothing
+				If StrComp(sfdNode.Path, Path, CompareMethod.Binary) = 0 Then Return sfdNode
+				sfdNode = sfdNode.NextNode
+			End While
+		Next
+		Return Nothing
+	End Function
 
 
 	''' <summary>
@@ -2007,6 +2019,7 @@ Public Class CSiteFolderCleaner
 							If Me.ProgNode.Update(i / PathsSiteFoldersAll.Length, "Detecting derived files (%)...", BoolCancelled) Then
 								Exit For
 							End If
+							If Not IO.Directory.Exists(PathsSiteFoldersAll(i)) Then Continue For
 
 							'== get any derived files in current folder and if any, append to main array
 							If Not GetDerivedFiles(PathsSiteFoldersAll(i), PathsDeleteFolder, PathsRecycleFolder, ErrorMessage) Then
@@ -2111,13 +2124,13 @@ Public Class CSiteFolderCleaner
 					DetectMisplacedAndInactiveDevices(PathsMisplacedWithData, PathsMisplacedWithoutData, PathsInactive, BoolCancelled, ErrorMessage)
 
 					'== save cache
-					If ErrorMessage = "" Then
+					If ErrorMessage = "" And Not BoolCancelled Then
 						SavePathsToCache(PathCacheFileDevMisplacedWithDataAppliedPaths, PathsMisplacedWithData, ErrorMessage)
 					End If
-					If ErrorMessage = "" Then
+					If ErrorMessage = "" And Not BoolCancelled Then
 						SavePathsToCache(PathCacheFileDevMisplacedWithoutDataAppliedPaths, PathsMisplacedWithoutData, ErrorMessage)
 					End If
-					If ErrorMessage = "" Then
+					If ErrorMessage = "" And Not BoolCancelled Then
 						SavePathsToCache(PathCacheFileDevInactiveAppliedPaths, PathsInactive, ErrorMessage)
 					End If
 				Else
