@@ -733,8 +733,8 @@ Public Class CTextRecord
         FirstRecord = LinkedList1
 
         If FirstRecord Is Nothing Then FirstRecord = LinkedList2
+        If LinkedList2 IsNot Nothing Then LinkedList2.PrevRecord = If(LinkedList1 IsNot Nothing, LinkedList1.LastRecord, Nothing)
         If LinkedList1 IsNot Nothing Then LinkedList1.LastRecord.NextRecord = LinkedList2
-        If LinkedList2 IsNot Nothing Then LinkedList2.PrevRecord = LinkedList1
 
         Return FirstRecord
     End Function
@@ -789,15 +789,15 @@ Public Class CTextRecord
         I = -1
         ReDim R(-1)
         Do
-            I = sText.IndexOf(FIELD_DELIMITER, I)
+            I = sText.IndexOf(FIELD_DELIMITER, I + 1)
             ReDim Preserve R(R.Length)
             R(R.Length - 1) = I
-        Loop While I > 0
+        Loop While I >= 0
 
         For I = 0 To R.Length - 2
             J = sText.IndexOf(FIELD_VALUE_DELIMITER, R(I)) + 1
             If J < R(I + 1) Then
-                K = R(I + 1) - R(I) + 1
+                K = R(I + 1) - R(I)
                 If Buffer.Length = 0 Then Buffer = FIELD_DELIMITER
                 Buffer &= sText.Substring(R(I) + 1, K)
             End If
