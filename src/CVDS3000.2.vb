@@ -566,7 +566,7 @@ Partial Public Class CVDS3000
             .CanRead = False
             .CanReloadApps = False
             .IsUserAdmin = False
-            .IsUserGuest = True
+            .IsUserGuest = False
             ' Any username other than the three listed is treated as ANONYMOUS.
             Select Case .Username
                 Case Is = STR_ADMINISTRATOR
