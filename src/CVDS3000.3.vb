@@ -5,7 +5,7 @@ Partial Public Class CVDS3000
 
     ''' <summary>
     ''' Returns -1 with no device, 0 for UNKNOWN and 1 on success. It returns -3 if #003 cannot be
-    ''' written or #002 cannot be read, -4 if #002 has fewer than three lines, and -5 if #002 cannot
+    ''' read or written or #002 cannot be read, -4 if #002 has fewer than three lines, and -5 if #002 cannot
     ''' be written.
     ''' </summary>
     Public Function SetUserPermissions(ByRef userObj As VDSUser, Optional UpdatePassAsWell As Boolean = False) As Integer
@@ -14,13 +14,15 @@ Partial Public Class CVDS3000
         ' The anonymous user has no password line in #002, so only its permissions are written.
         If userObj.UserType = VDSUserTypes.ANONYMOUS Then UpdatePassAsWell = False
         ' Permissions in #003 exist only for anonymous, USER1 and USER2, one line each in that
-        ' order. If the file cannot be read or has fewer than three lines, all three lines start
+        ' order. If the read gets no valid reply, -3 is returned and nothing is written. If the
+        ' file is missing, fails its CRC or has fewer than three lines, all three lines start
         ' blank, so other users' permissions are cleared on write.
         If userObj.UserType <> VDSUserTypes.ADMINISTRATOR Then
             Dim lines() As String, result As Integer
             Dim strOutput As String = ""
             result = DeviceFileRead(strOutput, "#003")
             If result < 1 Then
+                If result <> -408 And result <> -3 Then Return -3 'could not read device file
                 lines = {"", "", ""}
             Else
                 lines = Split(strOutput, INPUT_SEPARATOR)
@@ -380,6 +382,7 @@ Partial Public Class CVDS3000
 
             Else
                 'old firmware case
+                If cmdResp.Length = 0 Then GoTo exitGetEvents
                 rawData = cmdResp
                 returnCode = 1
             End If
@@ -567,7 +570,7 @@ afterCRCcheck:
                     If ModeAutomaticOperation = EnumAutoOperationModeConstants.Manual Then
                         If AppMsgBox("Downloaded profile data is corrupt!" & vbCrLf & vbCrLf & _
                                     "Do you want to try again?", _
-                                    MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, "") = MsgBoxResult.Yes Then
+                                    MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, "") = MsgBoxResult.Yes Then
                             numTries += 1
                             doRetry = True
                         End If
@@ -680,7 +683,7 @@ resturn:
             Else
                 'no data received from the meter
                 iPassCount += 1
-                ' Empty receives are counted over the whole download and never reset here. The
+                ' Empty receives are counted since the last good packet, which resets the count. The
                 ' second one ends the loop, and whatever was decoded so far is returned.
                 If iPassCount >= 2 Then Exit Do
             End If
@@ -742,6 +745,7 @@ resturn:
                 If cI > cu(2) Then cI = cu(2)
                 objCommStream.Send(Chr(CHAR_ACK) & Chr(cI))
                 iErrCount = 0
+                iPassCount = 0
                 sI += 1
             End If
             cIf = cI
