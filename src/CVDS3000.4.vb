@@ -83,6 +83,8 @@ Partial Public Class CVDS3000
                     Case "", "REFRESH_STATES"
                         Alarms = Nothing
                         Alarms.IsUploaded = False
+                        AlarmsCount = 0
+                        AlarmsIdx = 0
                         VDSDevice.CommandScheduler.GroupID = "ALARMS"
                         CacheAlarmsData()
                         ' Only a REFRESH_STATES load lets the scheduler re-run commands, and
