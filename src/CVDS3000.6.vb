@@ -784,11 +784,13 @@ Partial Public Class CVDS3000
                     IsCorrect = (Replace(tmpData, INPUT_SEPARATOR, vbCr) = tmpMACText)
 
                     If Not IsCorrect And AutoCorrect Then
-                        ' IsCorrect and WasCorrected are set before the write result is known. The
+                        ' IsCorrect and WasCorrected are set only when the write succeeds. The
                         ' return value below follows the write result.
                         intResponse = DeviceFileWrite(tmpMACText, "#133")
-                        IsCorrect = True
-                        WasCorrected = True
+                        If 0 < intResponse Then
+                            IsCorrect = True
+                            WasCorrected = True
+                        End If
                     End If
 
                     If 0 < intResponse Then
