@@ -426,7 +426,7 @@ Partial Public Class CVDS3000
                                      Optional ByRef FixedTemperatureGas As Boolean = False, _
                                      Optional ByRef FixedPressureAux As Boolean = False, _
                                      Optional ByRef FixedTemperatureCase As Boolean = False, _
-                                     Optional ByVal ErrorMessage As String = "") As Boolean
+                                     Optional ByRef ErrorMessage As String = "") As Boolean
         Dim strContent As String = ""
         Dim intContent As Integer
 
@@ -1016,6 +1016,10 @@ Partial Public Class CVDS3000
                 End If
             Next
 
+            If Not boolAllOK Then
+                If matchSeedCode.Success Then ErrorMessage = "no unlock code was accepted" Else ErrorMessage = "no seed code from device"
+            End If
+
             Return boolAllOK
 
         End If
@@ -1076,7 +1080,7 @@ Partial Public Class CVDS3000
 
     Property RefreshEnabled() As Boolean
         Get
-            Return ReturnFlagState(FlagsSuppressRefreshes, FLAG_SUPPRESS_REFRESHES_EXTERNAL)
+            Return Not ReturnFlagState(FlagsSuppressRefreshes, FLAG_SUPPRESS_REFRESHES_EXTERNAL)
         End Get
         Set(value As Boolean)
             ' Stored inverted: the flag set means refreshes are suppressed, so enabling clears it.
