@@ -359,10 +359,11 @@ Partial Public Class CVDS3000
         PROFID_ZIGBEE_RESPONSE_3 = 0
 
         LatencyProfiler.Initialise("Ack latency test", 1000)
-        ' Waits for other activity to finish before the WAKE flag is set. The flag is cleared only
-        ' after all cycles have run.
+        ' Waits for other activity to finish before the WAKE flag is set. The flag is cleared
+        ' after all cycles have run, or when a cycle fails.
         WaitUntilNotBusy(30.0F)
         SetFlagState(FlagsIsBusy, "WAKE", True, False)
+        Try
         ' 0 To 20 is inclusive, so the test runs 21 cycles.
         For i As Integer = 0 To 20
             LatencyProfiler.MarkStartCycle()
@@ -387,7 +388,9 @@ Partial Public Class CVDS3000
             End If
             LatencyProfiler.MarkEndCycle()
         Next
+        Finally
         SetFlagState(FlagsIsBusy, "WAKE", False, False)
+        End Try
         Debug.Print(LatencyProfiler.ReturnReport(1000.0, "0"))
         Debug.Print(globalProfiler.ReturnReport(1000.0, "0"))
 
