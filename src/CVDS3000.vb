@@ -286,6 +286,7 @@ Partial Public Class CVDS3000
             ' unrecognized.
             strReply = objCommStream.Receive(True, vbCrLf & ">", 5, 0, False)
             If CheckAbortConnectionRequested(Nothing) Then
+                Exit Do
             End If
 
             If (strReply <> "") Then boolTerminatorRecognized = strReply.EndsWith("\" & vbCrLf & ">")
