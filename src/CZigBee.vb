@@ -53,6 +53,8 @@ Public Class CZigBee
     Private RecvBuffer As String
     Private ZigBeeInbox As String
     Private IsInboxInCriticalSection As Boolean
+    Private ReadOnly InboxLock As New Object
+    Private ReadOnly RecvBufferLock As New Object
     Private IsClearBufferFlagged As Boolean = False
     Private TimeoutCounter As Integer
     Private debugBreak As Boolean = False
@@ -228,6 +230,7 @@ Public Class CZigBee
                 If tempRecvBuffer.Length > 0 And IsInboxInCriticalSection = False Then
                     ' If ReadInbox holds the flag, nothing is moved now; the text stays in
                     ' tempRecvBuffer and is tried again on the next 10 ms pass.
+                    SyncLock InboxLock
                     IsInboxInCriticalSection = True
                     ' InStrRev gives the 1-based start of the last CR LF. For "AB" & vbCrLf & "C"
                     ' it returns 3, so "AB" goes to the inbox and "C" waits in tempRecvBuffer for
@@ -241,6 +244,7 @@ Public Class CZigBee
                         ZigBeeInbox &= IIf(ZigBeeInbox.Length > 0, vbCrLf, "") & newRecvBuffer
                     End If
                     IsInboxInCriticalSection = False
+                    End SyncLock
                 End If
 
                 DebugOutLoops("ThListen", "Running...")
@@ -269,11 +273,14 @@ end_of_thread:
         While IsInboxInCriticalSection = True
             System.Threading.Thread.Sleep(10)
         End While
+        Dim Result As String
+        SyncLock InboxLock
         IsInboxInCriticalSection = True
         If ZigBeeInbox Is Nothing Then ZigBeeInbox = ""
-        Dim Result As String = ZigBeeInbox
+        Result = ZigBeeInbox
         ZigBeeInbox = ""
         IsInboxInCriticalSection = False
+        End SyncLock
 
         Return Result
 
@@ -952,8 +959,6 @@ end_of_init:
                 ' Acknowledge received packet and exit 
                 SendAck(Convert.ToByte(crc16nibbles, 16), dataLen)         ' neu 29/8/20
                 Exit Sub
-            Else
-                LastRecvPacketId = PrevPackID
             End If
 
         End If
@@ -976,10 +981,14 @@ end_of_init:
 
             If PayLoadASC.Length = 0 Then Exit Sub  ' string empty - nothing to handle
 
+            LastRecvPacketId = CInt("&H" & crc16nibbles)
+
             DebugOut("Data:", PayLoadASC.Replace(vbCr, "").Replace(vbLf, ""))
 
+            Threading.Monitor.Enter(RecvBufferLock)
             HasNewData = True
             RecvBuffer &= PayLoadASC
+            Threading.Monitor.Exit(RecvBufferLock)
 
         End If
 
@@ -1054,8 +1063,8 @@ end_of_init:
 
             If LocalClientAddress.Length > 0 Then
 
-                ' This loop has no attempt limit. It ends only when reply data has arrived or
-                ' LocalIsRunning turns False.
+                ' This loop has no attempt limit. It ends only when reply data has arrived, an
+                ' abort is requested or LocalIsRunning turns False.
                 While LocalIsRunning
 
                     result = WritePacket(BROADCAST_REPLY)
@@ -1075,6 +1084,8 @@ end_of_init:
                         End If
 
                     End If
+
+                    If CheckAbortConnectionRequested(Nothing) Then Exit While
 
                     Threading.Thread.Sleep(50)
 
@@ -1322,7 +1333,8 @@ end_of_init:
         End While
 
         LaunchNotResponding()
-        WritePacket = WritePacket
+        IsSending = False
+        Return 0
 
 ProcessWrite_End:
         IsSending = False
@@ -1332,10 +1344,6 @@ ProcessWrite_End:
 
     Public Function Write(ByRef Bytes() As Byte, ByVal Offset As Integer, ByVal Count As Integer) As Integer Implements IZigBee.Write
         On Error Resume Next
-        ' WritePacket increments OutPacketSeqNo as well, so each call of this overload advances
-        ' the number by two.
-        OutPacketSeqNo += 1
-        If OutPacketSeqNo > 250 Then OutPacketSeqNo = 1
         Dim PayLoad As String = AscEncoding.GetString(Bytes, Offset, Count)
         Return Write(PayLoad, False)
     End Function
@@ -1413,9 +1421,11 @@ ProcessWrite_End:
                 HoldReception = True
 
                 If RecvBuffer.Length > 0 Then
+                    Threading.Monitor.Enter(RecvBufferLock)
                     value = RecvBuffer
                     RecvBuffer = ""
                     HasNewData = False
+                    Threading.Monitor.Exit(RecvBufferLock)
                     HoldReception = False
                     Exit Do
                 Else
