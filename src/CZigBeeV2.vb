@@ -72,6 +72,8 @@ Public Class CZigBeeV2
     Private RecvBuffer As String
     Private ZigBeeInbox As String
     Private IsInboxInCriticalSection As Boolean
+    Private InboxLock As New Object
+    Private RecvBufferLock As New Object
     Private IsClearBufferFlagged As Boolean = False
     Private debugBreak As Boolean = False
     Private HeaderResponses As New Dictionary(Of String, StructResponseData)
@@ -193,9 +195,11 @@ Public Class CZigBeeV2
                     Exit Do
                 End Try
                 If ResponseHeader.Length > 0 Then Buffer &= ResponseHeader
-                ' This flag is a plain Boolean shared with ReadInbox, not a lock. While ReadInbox
-                ' holds it, bytes keep collecting in Buffer and are moved on a later pass.
+                ' This flag is a plain Boolean shared with ReadInbox, and InboxLock keeps the two
+                ' apart. While ReadInbox holds it, bytes keep collecting in Buffer and are moved
+                ' on a later pass.
                 If Buffer.Length > 0 And Not Me.IsInboxInCriticalSection Then
+                    SyncLock Me.InboxLock
                     Me.IsInboxInCriticalSection = True
                     ' InStrRev gives the 1-based position of the last CR LF. Everything before it
                     ' goes to the inbox and the text after the LF stays in Buffer, so a line split
@@ -208,6 +212,7 @@ Public Class CZigBeeV2
                         Me.ZigBeeInbox &= IIf(Me.ZigBeeInbox.Length > 0, vbNewLine, "") & ResponseHeader
                     End If
                     Me.IsInboxInCriticalSection = False
+                    End SyncLock
                 End If
                 Me.DebugOutLoops("ThListen", "Running...")
             End If
@@ -226,6 +231,7 @@ ExitSub:
         While Me.IsInboxInCriticalSection
             Threading.Thread.Sleep(NOMINAL_SLEEP)
         End While
+        SyncLock Me.InboxLock
         Me.IsInboxInCriticalSection = True
 
         If Me.ZigBeeInbox Is Nothing Then Me.ZigBeeInbox = ""
@@ -235,6 +241,7 @@ ExitSub:
         Me.ZigBeeInbox = ""
         Me.IsInboxInCriticalSection = False
         Return ret
+        End SyncLock
     End Function
 
     Private Sub ProcessingThread()
@@ -391,11 +398,13 @@ ExitSub:
         If Header = "" Then Header = Me.LastAckResponseHeader
         If Header <> "" Then
             Dim s As StructResponseData
+            Threading.Monitor.Enter(Me.HeaderResponses)
             If Me.HeaderResponses.TryGetValue(Header, s) Then
                 If s.Received Then
                     ret = s.Data
                 End If
             End If
+            Threading.Monitor.Exit(Me.HeaderResponses)
         End If
         Return ret
     End Function
@@ -442,19 +451,23 @@ ExitSub:
 
     Private Sub SetHeaderReceivedState(ByVal Header As String, ByVal NewState As Boolean, Optional ByVal Data As String = "")
         Dim s As New StructResponseData(NewState, Data)
+        SyncLock Me.HeaderResponses
         If Me.HeaderResponses.ContainsKey(Header) Then
             Me.HeaderResponses(Header) = s
         Else
             Me.HeaderResponses.Add(Header, s)
         End If
+        End SyncLock
     End Sub
 
     Private Function ReturnHeaderReceivedState(ByVal Header As String) As Boolean
+        SyncLock Me.HeaderResponses
         If Me.HeaderResponses.ContainsKey(Header) Then
             Return Me.HeaderResponses(Header).Received
         Else
             Return False
         End If
+        End SyncLock
     End Function
 
     Private Function ReturnHeaderReceivedData(ByVal Header As String) As String
@@ -757,7 +770,7 @@ ExitSub:
             ' A matching announcement line with no CR is answered and is not added to the receive
             ' buffer.
             If m.Success And data.IndexOf(vbCr) = -1 Then
-                Me.SendZigBeeCommand(BROADCAST_REPLY, "MSTC")
+                CreateThread(AddressOf Me.SendBroadcastReply).Start()
                 Dim resp As String = Me.GetZigBeeResponse()
                 Me.DebugOut("BROADCAST FOUND, RESETTING SESSION")
                 Exit Sub
@@ -765,13 +778,33 @@ ExitSub:
 
             Me.HasNewData = True
 
-            Me.RecvBuffer &= data
+            Me.AppendRecvBuffer(data)
 
             If MDACActive Then
                 MDACActive = False
             End If
         End If
     End Sub
+
+    Private Sub SendBroadcastReply()
+        Me.Write(BROADCAST_REPLY, True)
+    End Sub
+
+    Private Sub AppendRecvBuffer(ByVal data As String)
+        SyncLock Me.RecvBufferLock
+            Me.RecvBuffer &= data
+            Me.HasNewData = True
+        End SyncLock
+    End Sub
+
+    Private Function TakeRecvBuffer() As String
+        SyncLock Me.RecvBufferLock
+            Dim ret As String = Me.RecvBuffer
+            Me.RecvBuffer = ""
+            Me.HasNewData = False
+            Return ret
+        End SyncLock
+    End Function
 
     Private Sub ClearBuffer()
 
@@ -831,7 +864,7 @@ ExitSub:
             Me.TimeOutDeviceAck = TIMEOUT_DEVICE_ACK_SHORT
             If Me.ClientAddress.Length > 0 Then
                 ' There is no retry limit. The loop ends only when the probe is acknowledged with
-                ' data buffered, the listener stops, or the port is handed over.
+                ' data buffered, an abort is requested, the listener stops, or the port is handed over.
                 Do While Me.LocalIsRunning And Not Me.HandoverZigBee
                     Dim result As Integer
                     result = Me.WritePacket(BROADCAST_REPLY, True)
@@ -842,6 +875,7 @@ ExitSub:
                             Exit Do
                         End If
                     End If
+                    If CheckAbortConnectionRequested(Nothing) Then Exit Do
 
                     Threading.Thread.Sleep(50)
                 Loop
@@ -959,14 +993,13 @@ ExitSub:
 
         ' Static, so a single flag per instance guards every caller. A second caller waits up to
         ' TIMEOUT_WAIT_WRITEPACKET and then gets -2.
-        Static exclusiveBlock As Boolean = False
+        Static exclusiveBlock As Integer = 0
 
         Dim wait As Long
-        While exclusiveBlock
+        While Threading.Interlocked.CompareExchange(exclusiveBlock, 1, 0) <> 0
             Threading.Thread.Sleep(NOMINAL_SLEEP)
             If TimeoutExpired(wait, TIMEOUT_WAIT_WRITEPACKET) Then Return -2
         End While
-        exclusiveBlock = True
 
         ' Sequence numbers run from 1 to 250 and then wrap.
         Me.OutPacketSeqNo += 1
@@ -1029,6 +1062,7 @@ ExitSub:
                 If Me.ExpectedMsduHandle <> "" Then
 
                     Me.MDACActive = True
+                    Me.ResponseMDAC = False
 
                     Me.SendZigBeeCommand(sParams, "MDAC")
                     Dim w As Long = 0
@@ -1074,11 +1108,9 @@ ExitSub:
         ' When the last attempt ended rejected, ok is still set and the result is 0.
         If ok Then
             result = 0
-        Else
-            result = 1
         End If
 
-        exclusiveBlock = False
+        Threading.Interlocked.Exchange(exclusiveBlock, 0)
         Return result
     End Function
 
@@ -1086,8 +1118,6 @@ ExitSub:
         Dim s As String
 
         On Error Resume Next
-        Me.OutPacketSeqNo += 1
-        If Me.OutPacketSeqNo > 250 Then Me.OutPacketSeqNo = 1
         s = AscEncoding.GetString(Bytes, Offset, Count)
 
         Return Me.Write(s, True)
@@ -1121,9 +1151,7 @@ ExitSub:
             ' meanwhile.
             Me.HoldReception = True
             If Me.RecvBuffer.Length > 0 Then
-                ret = Me.RecvBuffer
-                Me.RecvBuffer = ""
-                Me.HasNewData = False
+                ret = Me.TakeRecvBuffer()
             End If
             Me.HoldReception = False
         End If
