@@ -104,10 +104,12 @@ Partial Public Class frmAdvanced
                     End If
                 End If
                 ' Every key is sent as one byte, including Enter and Escape, even though e.Handled
-                ' stops them reaching the box. A character above U+00FF makes CByte throw
-                ' OverflowException.
-                VDSDevice.CommStream.SendBytes({CByte(AscW(e.KeyChar))})
-                ExpectingData = True
+                ' stops them reaching the box. A character above U+00FF does not fit in a byte
+                ' and is not sent.
+                If AscW(e.KeyChar) <= 255 Then
+                    VDSDevice.CommStream.SendBytes({CByte(AscW(e.KeyChar))})
+                    ExpectingData = True
+                End If
             End If
         End If
     End Sub
@@ -147,8 +149,8 @@ Partial Public Class frmAdvanced
     End Sub
 
     ''' <summary>
-    ''' Opens the receive log for appending, with a marker line. The loop only ends once the box
-    ''' holds a path, so cancelling the browse dialog reopens it.
+    ''' Opens the receive log for appending, with a marker line. The loop ends once the box
+    ''' holds a path; cancelling the browse dialog with the box still empty returns False.
     ''' </summary>
     Public Function OpenLogFileRX() As Boolean
         Dim path As String = ""
@@ -159,6 +161,7 @@ Partial Public Class frmAdvanced
             path = txtPathLogRX.Text
             If path = "" Then
                 btnBrowseLogRX_Click(Nothing, Nothing)
+                If txtPathLogRX.Text = "" Then Return False
             Else
                 Exit Do
             End If
@@ -198,8 +201,9 @@ Partial Public Class frmAdvanced
 
     Private Sub btnBrowsePathInterval_Click(sender As Object, e As EventArgs) Handles btnBrowsePathInterval.Click
         OpenFMFile.Multiselect = True
-        OpenFMFile.ShowDialog(Me)
-        txtPathIntervalConform.Text = SafeJoin(OpenFMFile.FileNames, ";")
+        If OpenFMFile.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
+            txtPathIntervalConform.Text = SafeJoin(OpenFMFile.FileNames, ";")
+        End If
     End Sub
     Private Sub txtPathIntervalConform_DragEnter(sender As Object, e As DragEventArgs) Handles txtPathIntervalConform.DragEnter
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then e.Effect = DragDropEffects.Copy
@@ -297,8 +301,8 @@ Partial Public Class frmAdvanced
 
     Private Sub btnBrowseSiteFolder_Click(sender As Object, e As EventArgs) Handles btnBrowseSiteFolder.Click
         With FolderBrowserDialog
-            .SelectedPath = txtPathSiteFolder.Text
             .SelectedPath = PathSites
+            If txtPathSiteFolder.Text <> "" Then .SelectedPath = txtPathSiteFolder.Text
             .ShowNewFolderButton = False
             .Description = "Select site folder..."
             If .ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
@@ -385,11 +389,16 @@ Partial Public Class frmAdvanced
             EmulatedModem = New CEmulatedModem
             ' Set before listening so the setting applies from the first connection.
             EmulatedModem.Wrap305Numbers = chkWrap305Numbers.Checked
-            ' CInt throws if the port or baud text isn't numeric.
-            If EmulatedModem.StartListen(CInt(txtFakeModemPortNumber.Text), CInt(cmbFakeModemBaud.Text), where) Then
-            Else
+            ' CInt throws if the port or baud text isn't numeric; the start then counts as failed.
+            Try
+                If EmulatedModem.StartListen(CInt(txtFakeModemPortNumber.Text), CInt(cmbFakeModemBaud.Text), where) Then
+                Else
+                    EmulatedModem = Nothing
+                End If
+            Catch ex As Exception
                 EmulatedModem = Nothing
-            End If
+                where = ex.Message
+            End Try
         Else
             EmulatedModem.Disconnect()
             EmulatedModem = Nothing
