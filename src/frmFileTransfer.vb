@@ -16,7 +16,7 @@ Public Class frmFileTransfer
 
         ofdMain.Multiselect = False
         result = ofdMain.ShowDialog()
-        txtPathSource.Text = ofdMain.FileName
+        If result = DialogResult.OK Then txtPathSource.Text = ofdMain.FileName
 
         ' The path is stored only when it is not empty.
         If txtPathSource.Text.Length > 0 Then SettingsTestsTextRecord.SetValue("PATHSRC", txtPathSource.Text, "")
@@ -77,8 +77,11 @@ Public Class frmFileTransfer
 
             If Not thUploader Is Nothing Then
                 Try
+                    boolIsUploading = True
                     thUploader.Start()
                 Catch ex As Exception
+                    boolIsUploading = False
+                    thUploader = Nothing
                     MsgBox("Could not start an updating thread.", MsgBoxStyle.Critical)
                 End Try
             End If
@@ -93,8 +96,8 @@ Public Class frmFileTransfer
         boolIsUploading = False
     End Sub
     Private Sub tmrMain_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrMain.Tick
-        ' Remembers the previous tick's state, so the end of a transfer is handled once, on the
-        ' tick where uploading turns from True to False.
+        ' Remembers the previous tick's state; the end of a transfer is handled once, on the
+        ' first tick where uploading is False while the thread reference is still set.
         Static boolWasUploading As Boolean = False
         Dim FileLength As Integer
 
@@ -116,7 +119,7 @@ Public Class frmFileTransfer
             End If
         Else
 
-            If boolWasUploading Then
+            If boolWasUploading OrElse Not thUploader Is Nothing Then
 
                 ' Clearing the thread lets StartUploading accept the next upload.
                 thUploader = Nothing
@@ -125,12 +128,13 @@ Public Class frmFileTransfer
                 ' through the same size check as success.
                 If intReturnCodeXModemTransfer = 1 Or intReturnCodeXModemTransfer = -3 Then
 
+                    If intReturnCodeXModemTransfer = -3 Then strResultsMessage = "Uploaded file with CRC error."
                     If IsRunningOk() Then
                         ' If the size cannot be read, no message box is shown and the label keeps
-                        ' the success text.
+                        ' the text set above.
                         If VDSDevice.DeviceGetFileSize(strDestFilename, FileLength) = 1 Then
-                            If FileLength < pbProgress.Maximum Then
-                                MsgBox("WARNING: Failed to upload whole file (" & FileLength & "/" & pbProgress.Maximum & " bytes)", MsgBoxStyle.Exclamation)
+                            If FileLength < bytesBufferData.Length Then
+                                MsgBox("WARNING: Failed to upload whole file (" & FileLength & "/" & bytesBufferData.Length & " bytes)", MsgBoxStyle.Exclamation)
                                 strResultsMessage = "Failed to upload whole file."
                             Else
                                 If intReturnCodeXModemTransfer = -3 Then
