@@ -145,12 +145,16 @@ Public Class frmGetInput
                 If .IsVisibleTextBox Then
                     ReturnedText = txtInput.Text
                 ElseIf .IsVisibleComboBox Then
-                    If cbInput.SelectedIndex < 0 Then
-                        cbInput.SelectedIndex = 0
+                    If cbInput.Items.Count = 0 Then
+                        ReturnedText = ""
+                    Else
+                        If cbInput.SelectedIndex < 0 Then
+                            cbInput.SelectedIndex = 0
+                        End If
+                        ' The combo items were added in ListEntries order, so the combo index is also
+                        ' the ListEntries index.
+                        ReturnedText = .ListEntries(cbInput.SelectedIndex).TextToReturn
                     End If
-                    ' The combo items were added in ListEntries order, so the combo index is also
-                    ' the ListEntries index.
-                    ReturnedText = .ListEntries(cbInput.SelectedIndex).TextToReturn
                 End If
             End If
 
@@ -202,8 +206,10 @@ Public Class frmGetInput
                 txtInput.Top = nextHeight
                 txtInput.Width = Me.ClientRectangle.Width - 2 * txtInput.Left
 
-                txtInput.Text = .DefaultText
-                txtInput.SelectAll()
+                If ResizeForm Then
+                    txtInput.Text = .DefaultText
+                    txtInput.SelectAll()
+                End If
 
                 nextHeight = txtInput.Top + txtInput.Height + margin
             End If
@@ -215,18 +221,20 @@ Public Class frmGetInput
 
                 cbInput.Top = nextHeight
                 cbInput.Width = Me.ClientRectangle.Width - 2 * cbInput.Left
-                cbInput.Items.Clear()
-                If .ListEntries.Length > 0 Then
-                    For i = 0 To .ListEntries.Length - 1
-                        cbInput.Items.Add(.ListEntries(i).TextToDisplay)
-                        ' The default is matched case-insensitively against the returned key, not
-                        ' the label. The last match wins, and with no match the first entry is
-                        ' selected.
-                        If StrComp(.ListEntries(i).TextToReturn, .DefaultText, vbTextCompare) = 0 Then
-                            Index = i
-                        End If
-                    Next
-                    cbInput.SelectedIndex = Index
+                If ResizeForm Then
+                    cbInput.Items.Clear()
+                    If .ListEntries.Length > 0 Then
+                        For i = 0 To .ListEntries.Length - 1
+                            cbInput.Items.Add(.ListEntries(i).TextToDisplay)
+                            ' The default is matched case-insensitively against the returned key, not
+                            ' the label. The last match wins, and with no match the first entry is
+                            ' selected.
+                            If StrComp(.ListEntries(i).TextToReturn, .DefaultText, vbTextCompare) = 0 Then
+                                Index = i
+                            End If
+                        Next
+                        cbInput.SelectedIndex = Index
+                    End If
                 End If
 
                 nextHeight = cbInput.Top + cbInput.Height + margin
