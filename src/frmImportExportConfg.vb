@@ -25,7 +25,7 @@ Public Class frmImportExportConfg
         End If
     End Sub
 
-    Private Sub frmImportExportConfg_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
+    Private Sub frmImportExportConfg_Shown(sender As System.Object, e As System.EventArgs) Handles Me.Shown
 
         ' Stays True until the operation returns, so FormClosing refuses to close the form
         ' mid-transfer.
@@ -107,6 +107,7 @@ Public Class frmImportExportConfg
         For inext = 0 To file_list.Length - 1
             pbMain.Value = inext
 
+            Application.DoEvents()
             ' Cancelling here leaves without writing any backup file.
             If CancelFlag Then Exit Sub
 
@@ -256,8 +257,12 @@ ErrorExit:
             pbMain.Value = 0
             lblStatus.Text = "Restoring settings..."
             For inext = 0 To count - 1
+                Application.DoEvents()
                 ' Files already written before the cancel stay on the device.
-                If CancelFlag Then Exit Sub
+                If CancelFlag Then
+                    sr.Close()
+                    Exit Sub
+                End If
                 If Not IsRunningOk() Then GoTo ErrorExit
 
                 pbMain.Value = inext
@@ -301,15 +306,18 @@ ErrorExit:
             If failed_list.Length > 0 Then
                 MsgBox("Failed to update the following files:" & vbCrLf & failed_list, MsgBoxStyle.Critical)
             End If
+            sr.Close()
             OutputConsoleMessage("Uploaded (restored) device settings from: " & importFile, False, False)
             Return
         Else
             GoTo ErrorExit1
         End If
 ErrorExit:
+        sr.Close()
         MsgBox("Connection to the device is lost. Please reconnect and try again.", MsgBoxStyle.Critical)
         Exit Sub
 ErrorExit1:
+        sr.Close()
 
         MsgBox("The following file does not seem to be a valid VDS3000 backup file:" & vbCrLf & vbCrLf & importFile, MsgBoxStyle.Critical)
     End Sub

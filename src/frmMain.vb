@@ -1137,6 +1137,8 @@ Public Class frmMain
         If Not AppListBox("Back up the device settings to a file, or restore them from one:", "Back up...|Restore...", Choice, "Device settings") Then Exit Sub
         export_config_mode = (Choice = 1)
         frmImportExportConfg.ShowDialog(Me)
+        ' Shown runs only on a form's first showing, so each operation gets a new form.
+        frmImportExportConfg.Dispose()
     End Sub
 
     Private Sub miTemplateReportManager_Click(sender As Object, e As EventArgs) Handles miTemplateReportManager.Click
