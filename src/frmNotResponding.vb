@@ -17,7 +17,7 @@ Public Class frmNotResponding
 
     Private Sub btnAbortConnection_Click(sender As Object, e As EventArgs) Handles btnAbortConnection.Click
         ' DefaultButton2 makes No the default, so Enter alone does not disconnect.
-        Dim iAnswer As Integer = MsgBox("Are you sure you want to disconnect?", MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2)
+        Dim iAnswer As Integer = MsgBox("Are you sure you want to disconnect?", MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2)
         If iAnswer = MsgBoxResult.Yes Then
             boolAbortConnection = True
             Me.Close()
