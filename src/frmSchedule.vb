@@ -312,6 +312,7 @@ Public Class frmSchedule
     Private Sub btnScheduleGroupAdd_Click(sender As System.Object, e As System.EventArgs) Handles btnScheduleGroupAdd.Click
         ' The record exists before the row is added. The combo box is rebuilt so the new group can
         ' be assigned, and then its defaults load into the panel.
+        If CheckScheduleRequiresSaving() = vbCancel Then Exit Sub
         trSelectedScheduleGroup = AddNewScheduleGroup()
         ScheduleGroupListViewAppend(lvScheduleGroups, trSelectedScheduleGroup, True)
         PopulateScheduleGroupsComboBox()
@@ -655,7 +656,7 @@ Public Class frmSchedule
                         If response = vbCancel Then
                             ' On Cancel the previously selected row is selected again, and the
                             ' loaded group stays as it was.
-                            .Items(intSelectedIndex).Selected = True
+                            SelectScheduleGroupListViewItem(trSelectedScheduleGroup)
                         Else
                             trSelectedScheduleGroup = SelectedScheduleGroupTextRecord
                             SynchroniseScheduleGroupFormControls(trSelectedScheduleGroup)
@@ -780,6 +781,9 @@ Public Class frmSchedule
                     lvScheduleGroups.Items.Remove(lvScheduleGroups.SelectedItems(0))
                     ' The return value of Delete replaces the head of the group list.
                     trScheduleGroups = trSelectedScheduleGroup.Delete()
+                    trSelectedScheduleGroup = Nothing
+                    ReDim ChangedScheduleGroupControls(-1)
+                    UpdateScheduleDataControls()
                     SelectScheduleGroupListViewItem(NewTextRecord)
                     lbScheduleGroups.Visible = lvScheduleGroups.Items.Count = 0
                     ' The combo box is rebuilt so the deleted group can no longer be assigned.
