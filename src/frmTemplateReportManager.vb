@@ -326,7 +326,7 @@ Public Class frmTemplateReportManager
   End Property
 
   Private Sub chkAutoRefresh_CheckedChanged(sender As Object, e As EventArgs) Handles chkAutoRefresh.CheckedChanged
-    SettingsReportsRecord.SetValue("AUTOREFRESH", IIf(chkAutoRefresh.Checked, "1", "0"), "")
+    SettingsTextRecords.SetValue("AUTOREFRESH", IIf(chkAutoRefresh.Checked, "1", "0"), "")
     tmrMain.Enabled = (chkAutoRefresh.Checked And Not GlobalData.Closing)
     lbPreviewOutput.Text = IIf(chkAutoRefresh.Checked, "Output", "Output - double click inside window to refresh")
     boolSaveSettings = True
@@ -421,7 +421,7 @@ Public Class frmTemplateReportManager
         If .PreviewVisible Then
           If Not .MinSizeSet Then
             'Set minimum
-            Me.MinimumSize = New Size(MIN_FORM_WIDTH_PREVIEW_VISIBLE, TempHeight)
+            Me.MinimumSize = New Size(MIN_FORM_WIDTH_PREVIEW_VISIBLE, MIN_FORM_HEIGHT)
             .MinSizeSet = True
           End If
           If NewWidth < MIN_FORM_WIDTH_PREVIEW_VISIBLE Then NewWidth = MIN_FORM_WIDTH_PREVIEW_VISIBLE
