@@ -134,6 +134,7 @@ Public Class frmTestEmailSMS
         End If
 
         If strDeviceCommand.Length > 0 And TestParameter.Length > 0 Then
+            TestResultSuccessful(intTestID) = False
 
             If (IsRunningOk()) Then
 
