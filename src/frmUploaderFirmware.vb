@@ -17,6 +17,7 @@ Public Class frmUploaderFirmware
     Dim UpdateFailed As Boolean
     Dim UpdateCancelled As Boolean
     Dim UpdateResponseMessage As String
+    Private ReadOnly UpdateMessageLock As New Object
     Private Sub StartUpdating()
 
         ' Aborts any earlier thread and resets every flag before a new run.
@@ -58,6 +59,7 @@ EndSub:
 
         IsUpdaterRunning = False
         IsUpdateFinish = False
+        UpdateResponseMessage = ""
 
         Finished = False
         UpdateFailed = False
@@ -97,7 +99,7 @@ EndSub:
 
     Private Sub frmUploader_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles MyBase.FormClosing
 
-        frmMain.btnUpdateFirmware.Visible = Not IsUpdateFinish
+        frmMain.btnUpdateFirmware.Visible = Not (IsUpdateFinish Or Finished)
 
 
         '' Abort the uploading of a file.
@@ -277,6 +279,7 @@ EndProc:
         If Progress > NewFirmwareData.Length Then Progress = NewFirmwareData.Length
 
         '' Display the messages from the update thread.
+        SyncLock UpdateMessageLock
         If UpdateMessageString <> "" Then
             lbUpdateMessage.BackColor = UpdateMessageColor
             lbUpdateMessage.Text = UpdateMessageString
@@ -284,6 +287,7 @@ EndProc:
             ' Cleared so each message from the worker is applied only once.
             UpdateMessageString = ""
         End If
+        End SyncLock
 
         If IsUpdaterRunning Then
 
@@ -403,8 +407,10 @@ EndProc:
     ''' </summary>
     Private Sub SetUpdateMessage(ByVal Message As String, ByVal Color As Color)
 
-        UpdateMessageString = Message
-        UpdateMessageColor = Color
+        SyncLock UpdateMessageLock
+            UpdateMessageString = Message
+            UpdateMessageColor = Color
+        End SyncLock
 
     End Sub
 
