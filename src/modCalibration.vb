@@ -869,7 +869,7 @@ Module modCalibration
                 Else
                     '   clear the path for the recovery file (1.6.14)
                     PathCalRecovery = ""
-                    MsgBox("Failed to save calibration data", vbExclamation)
+                    If MsgBox("Failed to save calibration data", MsgBoxStyle.Exclamation + MsgBoxStyle.RetryCancel) = MsgBoxResult.Cancel Then Exit Do
                 End If
 
             Loop Until calibPath <> ""
@@ -1855,6 +1855,9 @@ ErrHandler:
         Dim presScaleOffset As Double
         Dim pressDeviceRefUnits As Double
 
+        presScaleOffset = DEFAULT_BASE_PRESSURE
+        If Calibration.Data.Sensors.AtmPressureOffset > 0 Then presScaleOffset = Calibration.Data.Sensors.AtmPressureOffset
+        isDevicePressureAbs = UCase(Trim(Calibration.Data.UnitPressureReference)).EndsWith("G")
         ConvertPressureUnits(pressDevice, Calibration.Data.UnitPressureDevice, Calibration.Data.UnitPressureReference, pressDeviceRefUnits, isDevicePressureAbs, presScaleOffset)
 
         ' 1.3.2 Errors based on IsGauge code reviewed below
@@ -1989,6 +1992,7 @@ ErrHandler:
         If Not ConvertPressureUnits(value, Calibration.Data.UnitPressureReference, Calibration.Data.UnitPressureDevice, convertedReading) Then
             AppMsgBox("Failed to convert reference pressure (" & FormatPressure(value, Calibration.Data.UnitPressureReference, "", Nothing) &
                       ") to device units [" & Calibration.Data.UnitPressureDevice & "]", vbOKOnly, "")
+            Return (Not IsPointOne) And (Not bCalibrateFor845)
         End If
 
         '   Do the work
@@ -2604,13 +2608,13 @@ ErrHandler:
 
         If Calibration.Data.Calibration.Departure.IsConducted Then
             frmMain.btnCalDepUpdate.Enabled = True
-            WizPages(StepNo).IsNextEnabled = True ' 1.4
+            WizPages(9).IsNextEnabled = True ' 1.4
             If (refTemperature = "-9999") And (refPressure = "-9999") Then _
                             Exit Sub '   user must have already performed test, and just wants to re-update the volume
 
         Else
             frmMain.btnCalDepUpdate.Enabled = True
-            WizPages(StepNo).IsNextEnabled = False '       1.5.3    1.4
+            WizPages(9).IsNextEnabled = False '       1.5.3    1.4
 
         End If
 
@@ -2769,7 +2773,7 @@ ErrHandler:
                 Do
 
                     If Not IsRunningOk() Then
-                        Exit Function
+                        GoTo CalcCancel1
 
                     ElseIf Not GasMeter.GetLiveReadings(objLiveReadings, uncorrectedStr) Then
                         '   live readings, but cannot get to the data
@@ -2792,7 +2796,7 @@ ErrHandler:
                     If (dblIndex > 30) Or IsCancelRequested Then
 
                         If MsgBox("No pulse has yet been detected. Would you like to continue detection?", MsgBoxStyle.Question + MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                            frmMain.btnCalArrCalc.Enabled = True
+                            If IsArrivalTest Then frmMain.btnCalArrCalc.Enabled = True Else frmMain.btnCalDepCalc.Enabled = True
                             dblIndex = 0
                         Else
                             GoTo CalcCancel1
