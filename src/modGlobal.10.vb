@@ -430,6 +430,7 @@ Partial Module modGlobal
 
         IsFirstCall = (FolderCount = 0)
         FolderCount = FolderCount + 1
+        Try
         If IsFirstCall Then
             ReDim AllFolders(-1)
         End If
@@ -456,7 +457,9 @@ Partial Module modGlobal
 
         FindFolders = AllFolders
 
-        FolderCount = FolderCount - 1
+        Finally
+            FolderCount = FolderCount - 1
+        End Try
     End Function
     ''' <summary>
     ''' Collects directories into a Static array across recursion. Only the outermost call returns
@@ -476,6 +479,7 @@ Partial Module modGlobal
         FolderCount = Directories.Length 'index of starting point to insert the newly discovered entries into the array
 
         SearchCounter = SearchCounter + 1
+        Try
 
         NewDirectories = Directory.GetDirectories(RootPath)
 
@@ -492,7 +496,9 @@ Partial Module modGlobal
             Next
         End If
 
-        SearchCounter = SearchCounter - 1
+        Finally
+            SearchCounter = SearchCounter - 1
+        End Try
 
         If SearchCounter = 0 Then
             ReturnDirectories = Directories
