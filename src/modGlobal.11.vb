@@ -96,6 +96,9 @@ Partial Module modGlobal
                         ' then are removed, and removed items are never put back.
                         If CnSt.IsCleared Then CType(CnSt.Control, ComboBox).Items.Clear()
 
+                    Case "CheckBox"
+                        CType(CnSt.Control, CheckBox).Checked = CnSt.Checked
+
                     Case "ListView"
                         If CnSt.IsCleared Then CType(CnSt.Control, ListView).Items.Clear()
 
