@@ -372,6 +372,7 @@ Partial Module modGlobal
         ok = False
         copy = True
         s = ""
+        ErrorMessage = ""
 
         If File.Exists(PathSource) Then
             ' A missing destination is always copied to.
@@ -396,8 +397,8 @@ Partial Module modGlobal
             ErrorMessage = "Source file not found: """ & PathSource & """"
         End If
 
-        ' Success is read from ErrorMessage, which is never cleared here. A caller must pass an
-        ' empty string for a successful copy to return True.
+        ' Success is read from ErrorMessage, which is cleared at the start, so text left from an
+        ' earlier call does not affect the result.
         Return ErrorMessage = ""
 
     End Function
@@ -658,7 +659,7 @@ Partial Module modGlobal
 
         ' Tag is used as it is here, without the folder-existence fallback that ReturnPathTextBox
         ' applies.
-        t = CType(TextBox.Tag, String)
+        t = If(CType(TextBox.Tag, String), "")
 
         u = ReturnPathAbsolute(t, TextBox.Text)
 
@@ -686,9 +687,13 @@ Partial Module modGlobal
                                                   Optional ByVal Pulsate As Boolean = False) As Boolean
         ' ControlObjects must not be Nothing despite its default. A Timer in the array is
         ' registered as the shared timer, as for a single call.
+        Dim Result As Boolean = False
         For Each Item As Object In ControlObjects
-            HandleControlColorTransition(Item, StartColor, EndColor, PeriodMilliseconds, Pulsate)
+            If HandleControlColorTransition(Item, StartColor, EndColor, PeriodMilliseconds, Pulsate) Then
+                Result = True
+            End If
         Next
+        Return Result
     End Function
 
     ''' <summary>
