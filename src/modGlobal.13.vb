@@ -164,7 +164,7 @@ Partial Module modGlobal
 
         TrimFileExtension = Filename
         'Trim extension
-        Pos = InStr(Filename, ".", CompareMethod.Binary)
+        Pos = InStrRev(Filename, ".", , CompareMethod.Binary)
         If Pos > 0 Then _
             TrimFileExtension = Left(Filename, Pos - 1)
 
@@ -497,7 +497,7 @@ Partial Module modGlobal
                             boolAbortConnection = True
                             Call AutoExecuteOperation(AutoOperationConstants.CONNECTION_ABORTED_BY_WATCHDOG, Format(Duration, "0"), "")
                             PreviousRequestInactivityDisconnectTime = Now
-                            Exit Do
+                            If Not (ModeAutomaticOperation = EnumAutoOperationModeConstants.AutoCommandLine) Then Exit Do
                         End If
                     ElseIf ModeAutomaticOperation = EnumAutoOperationModeConstants.AutoCommandLine Then
                         'Check that auto-disconnect request has not yet timed out from being in the process of being requested
@@ -589,15 +589,15 @@ Partial Module modGlobal
             'Files which have a common phone number and DialExactly set to no, should cause the next dialnum file (which is dialexactly yes) to be ignored
             Dim iDimB As Integer = DialInfo.Length - 1
             For i = 0 To iDimB
-                If DialInfo(i)(1) = "2" Then
-                    DialInfo(i)(1) = "200"
+                If DialInfo(i)(3) = "2" Then
+                    DialInfo(i)(3) = "200"
                     If i > 0 Then
                         If DialInfo(i - 1)(1) = DialInfo(i)(1) Then
                             If DialInfo(i - 1)(3) = "1" Then _
                                 DialInfo(i - 1)(3) = "100"
                         End If
                     End If
-                    If i < DialInfo.Length - 2 Then
+                    If i < DialInfo.Length - 1 Then
                         If DialInfo(i + 1)(1) = DialInfo(i)(1) Then
                             If DialInfo(i + 1)(3) = "1" Then _
                                 DialInfo(i + 1)(3) = "100"
@@ -653,7 +653,7 @@ Partial Module modGlobal
                                     Optional ByVal ModemComPort As String = "COM1", _
                                     Optional ByVal IncludeDeviceAddress As Boolean = True, _
                                     Optional ByVal ExcludeAppNameExe As Boolean = False, _
-                                    Optional ByVal ErrorMessage As String = "" _
+                                    Optional ByRef ErrorMessage As String = "" _
                      ) As Boolean
 
         Dim i As Integer
