@@ -321,8 +321,8 @@ Public Function CheckDeviceHasReports(ByVal Path As String) As Boolean
   If IO.Directory.Exists(strPathOnDevice) Then
     '
     ' CHECK IF DEVICE HAS NEW PLATFORM ACCESSIBLE FILES
-    If IO.Directory.GetFiles(strPathOnDevice & "\EventLog", "*.*").Length > 0 Then Return True
-    If IO.Directory.GetFiles(strPathOnDevice & "\Profile", "*.*").Length > 0 Then Return True
+    If IO.Directory.Exists(strPathOnDevice & "\EventLog") AndAlso IO.Directory.GetFiles(strPathOnDevice & "\EventLog", "*.*").Length > 0 Then Return True
+    If IO.Directory.Exists(strPathOnDevice & "\Profile") AndAlso IO.Directory.GetFiles(strPathOnDevice & "\Profile", "*.*").Length > 0 Then Return True
     '
   End If
   '
@@ -490,7 +490,7 @@ Public Sub PaintZigBeeLinkQuality(Optional ByVal Value As Double = -1, Optional 
       '
     End If
     '
-    If clr <> Colors(0) Then bsh = New SolidBrush(clr)
+    If clr <> Colors(0) Then bsh.Dispose() : bsh = New SolidBrush(clr)
     '
     intXNew = CInt(sngWidthBar * (intCount + 1))
     pt1.X = intXNew
@@ -509,6 +509,8 @@ Public Sub PaintZigBeeLinkQuality(Optional ByVal Value As Double = -1, Optional 
     '
   Next
   '
+  bsh.Dispose()
+  Pen.Dispose()
   ReturnedOpacity = sngOpacity
   '
   On Error GoTo 0
@@ -547,6 +549,7 @@ Public Function SaveToDisk(ByVal Path As String, ByVal Data() As Byte, Optional 
   Dim strError As String = ""
   Dim fErrorOnSave As Boolean = False
   Dim fSuccessOnSave As Boolean = False
+  Dim fSafeSaveTried As Boolean = False
   '
   strFilename = IO.Path.GetFileName(Path)
   strPath = IO.Path.GetDirectoryName(Path)
@@ -610,6 +613,8 @@ Public Function SaveToDisk(ByVal Path As String, ByVal Data() As Byte, Optional 
         End If
       End If
       If fErrorOnSave Then
+        If fSafeSaveTried AndAlso ModeAutomaticOperation <> EnumAutoOperationModeConstants.Manual Then Exit Do
+        fSafeSaveTried = True
         strPath = PathSafeSave
         ' The fallback reuses the originally requested file name inside PathSafeSave.
         ' ReturnUniqueFilePath writes the numbered name back into strFilename through its ByRef
