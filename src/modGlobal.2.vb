@@ -513,6 +513,7 @@ Partial Module modGlobal
                         branch = Nodes(0)
                     Else
                         branch = ptr.FirstNode
+                        ptr = Nothing
                     End If
 
                     Do Until branch Is Nothing
