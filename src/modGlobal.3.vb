@@ -127,7 +127,7 @@ Partial Module modGlobal
                        & vbCrLf & vbCrLf & "Ensure all files are closed before trying again.", MsgBoxStyle.Exclamation, "")
             ' Keep working from the old folder when the move failed.
             strLocalPath = strCurPath
-        Else
+        End If
             UpdatePathNames(strLocalPath, VDSSettings.Device.SerialNo)
 
             ' blnMovedSiteFolder is passed ByRef, so creating any of these folders also forces the
@@ -142,7 +142,6 @@ Partial Module modGlobal
             End If
 
             If SaveDeviceAndSiteData Or blnMovedSiteFolder Or ForceLoadSitesList Then LoadSitesList()
-        End If
 
     End Sub
 
