@@ -108,9 +108,10 @@ Partial Module modGlobal
         Else
           ' Check to see if device is still on the same COM port... 
           If Not ZigbeePortDetector.DetectOnPort(.cbConZigbee.SelectedItem.ToString) Then
+            PortName = .cbConZigbee.SelectedItem.ToString
             ZigbeePortDetector.Refresh(True, 1)
             UpdateZigbeeControls()
-            AppMsgBox("ZigBee dongle not responding on port " & Config.ZigBeePortName, MsgBoxStyle.Critical, "")
+            AppMsgBox("ZigBee dongle not responding on port " & PortName, MsgBoxStyle.Critical, "")
             ' Early exits happen before ConnectingToDevice is set and before SaveConfigData, so
             ' there is no state to undo.
             GoTo Disconnect
@@ -723,7 +724,7 @@ Disconnect:
         frmMain.StatusProgress.Visible = True
 
       End If
-    ElseIf strActive.Length = 0 Or (intCounter = 0 And UseCounter) Then
+    ElseIf (strActive.Length = 0 And Not UseCounter) Or (intCounter = 0 And UseCounter) Then
       ' Hide the progress bar if visible...
       If frmMain.StatusProgress.Visible Then
         SetTreeSitesEnabledState(True)
