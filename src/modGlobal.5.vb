@@ -40,7 +40,7 @@ Partial Module modGlobal
     End Function
 
     Public Function ReturnNavMapPageIndex(ByVal PageKey As String, ByVal PageIDs As ClassNavMapPageData) As Integer
-        If PageIDs IsNot Nothing Or PageKey = "" Then
+        If PageIDs IsNot Nothing AndAlso PageKey <> "" Then
             Dim PageIndex As Integer
             For PageIndex = 0 To PageIDs.Pages.Length - 1
                 ' Keys compare without regard to case, and the first matching page wins.
@@ -72,6 +72,7 @@ Partial Module modGlobal
                 End If
                 PageData = PageData.Pages(PageIndex)
             Next
+            Result = PageData
         End If
         Return Result
     End Function
@@ -360,6 +361,7 @@ Partial Module modGlobal
                 ' provider and restarts its text tracking.
                 If ControlQueue(QueueIndex).Control Is ControlToPopulate Then Exit For
             Next
+            If QueueIndex = ControlQueue.Length And TextValueProvider Is Nothing Then Return ControlQueue.Length > 0
             If QueueIndex = ControlQueue.Length And TextValueProvider IsNot Nothing Then ReDim Preserve ControlQueue(QueueIndex)
             With ControlQueue(QueueIndex)
                 .Control = ControlToPopulate
@@ -398,7 +400,8 @@ Partial Module modGlobal
                                 End If
                             End If
                             ' IsPending holds the latest provider read made during this call.
-                            If IsPending Then HasPending = True
+                            ' Entries of another group also keep the queue, so they are not lost.
+                            If IsPending Or .TextValueProvider.GroupName <> ActiveGroup Then HasPending = True
                         End If
                     End With
                 Next
