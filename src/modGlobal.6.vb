@@ -81,7 +81,7 @@ Partial Module modGlobal
     ''' A field whose device value already equals Text is recorded as neither success nor failure.
     ''' Only an actual write adds a name to one of the lists.
     ''' </summary>
-    Private Sub Inline846_SyncTextOnDevice(Command As UShort, ByRef Text As String, Description As String, SuccessfulNames As String(), FailedNames As String())
+    Private Sub Inline846_SyncTextOnDevice(Command As UShort, ByRef Text As String, Description As String, ByRef SuccessfulNames As String(), ByRef FailedNames As String())
         Dim strDevVal As String = Inline846.ReturnDeviceValueText(Command)
         ' The comparison uses the unfiltered text, while the write sends only
         ' VALID_DEVICE_CHARACTERS.
@@ -100,7 +100,7 @@ Partial Module modGlobal
     ''' The device string is read first because its format string (strDevForm) must be passed back
     ''' on the write. If the read fails, the field counts as failed without a write attempt.
     ''' </summary>
-    Private Sub Inline845_SyncTextOnDevice(StringID As STRID845, ByRef Text As String, Description As String, SuccessfulNames As String(), FailedNames As String())
+    Private Sub Inline845_SyncTextOnDevice(StringID As STRID845, ByRef Text As String, Description As String, ByRef SuccessfulNames As String(), ByRef FailedNames As String())
         Dim strDevVal As String = ""
         Dim strDevForm As String = ""
         Dim boolCheck As Boolean = False
@@ -252,14 +252,14 @@ Partial Module modGlobal
         If Inline846 IsNot Nothing Then
             strGetVal = Inline846.ReturnDeviceValueTexts({1040, 1041, 1042}, False)
             Dim i As Integer
+            For i = 0 To strGetVal.Length - 1
+                strGetVal(i) = RemoveCharacters(strGetVal(i), vbCrLf)
+            Next
             With Config.Device.Site
                 If SetTextValue(.SiteName, strGetVal(0), False) Then boolCheck = True
                 If SetTextValue(.Street, strGetVal(1), False) Then boolCheck = True
                 If SetTextValue(.City, strGetVal(2), False) Then boolCheck = True
             End With
-            For i = 0 To strGetVal.Length - 1
-                strGetVal(i) = RemoveCharacters(strGetVal(i), vbCrLf)
-            Next
         End If
         Return boolCheck
     End Function
