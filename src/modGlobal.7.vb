@@ -302,7 +302,10 @@ Partial Module modGlobal
                         If alarmData.bitmask > 0 Then
                             'reading device registry file if it has a bitmask attached
                             data = "0"
-                            VDSDevice.DeviceFileRead(data, fileNoStr)
+                            If VDSDevice.DeviceFileRead(data, fileNoStr) < 1 Then
+                                AppMsgBox("Error reading alarm trigger value for '" & alarmData.Title & "'.", MsgBoxStyle.Critical, "")
+                                Return False
+                            End If
                             If CInt(alarmValue) = 1 Then
                                 data = CStr(CLng(data) Or alarmData.bitmask)
                             Else
