@@ -358,6 +358,7 @@ Partial Module modGlobal
         Dim serialnumber As String = ""
 
         line = sr.ReadLine()
+        If line Is Nothing Then GoTo LoadError
 
         ' The serial is the text before the first space. "12345 30 PSIG" gives "12345". A line
         ' with no space is used whole.
@@ -391,6 +392,7 @@ Partial Module modGlobal
         ' Reads exactly the counted number of lines, each filling index Idx of both arrays.
         Do Until Coeffs <= 0
             line = sr.ReadLine()
+            If line Is Nothing Then GoTo LoadError
             line = line.Trim
             CoeffStart = line.IndexOf(" ")
             ' A line with no space after trimming is skipped, so both of its entries stay 0. It
@@ -399,11 +401,12 @@ Partial Module modGlobal
                 Coeff1 = line.Substring(0, CoeffStart).Trim
                 Coeff2 = line.Substring(CoeffStart).Trim
 
-                ' A value that does not convert leaves that entry at 0 without any message.
+                ' A value that does not convert goes to LoadError.
                 Try
                     ps(Idx) = CDbl(Coeff1)
                     pp(Idx) = CDbl(Coeff2)
                 Catch ex As Exception
+                    GoTo LoadError
                 End Try
             End If
 
