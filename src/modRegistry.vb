@@ -96,7 +96,7 @@ Module modRegistry
     If ErrorCode = ERROR_NONE Then
       ' lpcbData counts the trailing NUL, so one character is dropped. For example, "COM3" comes
       ' back as 5 and Left keeps 4.
-      ReturnedValue = Left(lpData, lpcbData - 1)
+      ReturnedValue = Left(lpData, Math.Max(lpcbData - 1, 0))
       ReturnCode = True
     End If
 
