@@ -297,6 +297,9 @@ Module modScheduler
                             ' month. The anchor's time of day carries over to every generated
                             ' date.
                             TargetMonth = FirstDayOfMonth.AddMonths(WeekOffset) 'the first day of the month in which to generate records
+                            ' Every date in the target month is on or after TargetMonth, so no later month can
+                            ' add a date once the cut-off is reached.
+                            If Not (TargetMonth < CutOffDate) Then Exit While
                             CurrentMonthInYearIndex = TargetMonth.Month - 1
                             Select Case MonthType
                                 Case ModScheduler.MONTH_TYPE_DAYS_IN_MONTH
@@ -862,7 +865,7 @@ Module modScheduler
             DateText = "Today " & ReturnedDateText
         ElseIf (TargetDate >= TomorrowDate) And (TargetDate < TomorrowDate.AddDays(1)) Then
             DateText = "Tomorrow " & ReturnedDateText
-        ElseIf ts.Days < 7 Then
+        ElseIf (ts.Ticks >= 0) And (ts.Days < 7) Then
             DateText = DayText(TargetDate.DayOfWeek) & " " & ReturnedDateText
         End If
         Return DateText
@@ -1059,8 +1062,10 @@ Module modScheduler
                                     ErrorDescription = trScheduledEvent.Value(ModScheduler.FN_MESSAGE, "")
                                 End If
                                 trScheduledEvent.SetValue(ModScheduler.FN_STATUS, FV_STATUS_FAIL, "")
-                                ListViewItem.ForeColor = Color.Red
-                                ListViewItem.SubItems(2).Text = "Failed: " & ErrorDescription
+                                If Not (ListViewItem Is Nothing) Then
+                                    ListViewItem.ForeColor = Color.Red
+                                    ListViewItem.SubItems(2).Text = "Failed: " & ErrorDescription
+                                End If
                             End If
 
                         Else
@@ -1099,6 +1104,8 @@ Module modScheduler
             ScheduledEventTextRecord.SetValue(ModScheduler.FN_MESSAGE, SchedulerMessage, "")
             RetryCount = ScheduledEventTextRecord.ValueInt(FN_COUNT_RETRY, 0)
             ListViewItem = ReturnScheduleTaskSummaryListViewItem(trScheduledEvent)
+            ' A task whose row is no longer listed is recorded on a row that is not shown.
+            If ListViewItem Is Nothing Then ListViewItem = New ListViewItem({"", "", ""})
             If SchedulerStatus = FV_STATUS_COMPLETED Then
                 LogConsole.AddEntry("Completed successfully!", "")
                 LogConsole.SaveFile()
