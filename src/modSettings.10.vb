@@ -433,7 +433,7 @@ AU_FORMAT_ERROR:
         With frmMain
             ' The coefficient files hold colon-separated values in order, Z1 to Z6.
             aV = Split(eV, ":")
-            If aV.Length < 5 Then GoTo AU_FORMAT_ERROR
+            If aV.Length < 6 Then GoTo AU_FORMAT_ERROR
             .txtConfTransZ1.Text = aV(0)
             .txtConfTransZ2.Text = aV(1)
             .txtConfTransZ3.Text = aV(2)
@@ -448,7 +448,7 @@ AU_FORMAT_ERROR:
             If i < 1 Then GoTo AU_FORMAT_ERROR
 
             aV = Split(eV, ":")
-            If aV.Length < 5 Then GoTo AU_FORMAT_ERROR
+            If aV.Length < 6 Then GoTo AU_FORMAT_ERROR
             .txtConfTransG1.Text = aV(0)
             .txtConfTransG2.Text = aV(1)
             .txtConfTransG3.Text = aV(2)
@@ -504,7 +504,7 @@ AU_FORMAT_ERROR:
         Dim somethingChanged As Boolean = True
 
         ' Define as regular expression        
-        Dim rV As New Regex("^(-|\+)?(\d*\.)?\d*((D|E)(-|\+)?\d*)?$", Text.RegularExpressions.RegexOptions.IgnoreCase)
+        Dim rV As New Regex("^(-|\+)?(\d+(\.\d*)?|\.\d+)((D|E)(-|\+)?\d*)?$", Text.RegularExpressions.RegexOptions.IgnoreCase)
         Dim tV As Match
         Dim tC As TextBox = Nothing
         Dim gs(1) As String
