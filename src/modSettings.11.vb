@@ -376,9 +376,9 @@ SaveFailed:
                     Next
                 End If
 
-                ' Runs whenever all three intervals were 0 before, even when none is being set
+                ' Runs only when all three intervals were 0 before and at least one is being set
                 ' now. A failed profiler read also blocks the save.
-                If ErrorText = "" And WasStreamingDisabled Then
+                If ErrorText = "" And WasStreamingDisabled And StreamingEnabled Then
                     If Not ProfilerIntervalsSafeForDataStreaming(UnsafeProfilers) Then ErrorText = "Cannot activate data streaming if a profile interval is less than " & CStr(2.0) & " minutes. Ensure that all profile intervals are set to " & CStr(2.0) & " minutes or greater in the 'Wakeup Schedule' tab."
                 End If
 
