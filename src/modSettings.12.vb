@@ -131,8 +131,8 @@ Partial Module modSettings
     Public Function PackWakeScheduleTime(ByVal Duration As Integer, ByVal UnitIndex As Integer) As Integer
         ' The clamp keeps the duration in six bits and the unit in two, so the Or cannot spill
         ' into the other field.
-        Duration = ReturnBoundedValue(Duration, 0, 63)
-        UnitIndex = ReturnBoundedValue(UnitIndex, 0, 3)
+        Duration = Math.Min(Math.Max(Duration, 0), 63)
+        UnitIndex = Math.Min(Math.Max(UnitIndex, 0), 3)
         Return (UnitIndex << 6) Or Duration
     End Function
     Public Function GetWakeupScheduleTotalSeconds(ByVal nudValue As NumericUpDown, ByVal cbUnits As ComboBox, ByRef ReturnedTotalSeconds As Double) As Boolean
@@ -217,6 +217,7 @@ Partial Module modSettings
                     End If
                 End With
             Next
+            If FailureDescOnFirstFail.Length > 0 Then ErrorMessage = Join(FailureDescOnFirstFail, vbCrLf)
         Else
             ErrorMessage = "Not connected to VDS3000"
         End If
