@@ -176,9 +176,9 @@ Partial Module modSettings
                     ' 1 = gauge
 
                     ' Save the current type into a tag field so that we know when it changes.
-                    UpdateFixedPressureUnitControls(sResponse)
-
                     sResponse = sResponse.ToLower
+
+                    UpdateFixedPressureUnitControls(sResponse)
                     With frmMain.cbConfTransPressType
                         .Enabled = True
                         .SelectedIndex = IIf(sResponse = "a", 0, 1)
