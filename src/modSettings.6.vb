@@ -265,9 +265,11 @@ Partial Module modSettings
 
             s = iRet.ToString
             ' This value is written on every save, whether or not a selection changed. A failed
-            ' write here does not jump to the error path; it only leaves bChanged as it was.
+            ' write here jumps to the error path like the other fields.
+            If Not IsRunningOk() Then Exit Sub
             iRet = VDSDevice.DeviceFileWrite(s, VDS_FILE_SAMPLER_FFC, False, 0)
-            If iRet > 0 Then bChanged = True
+            If iRet < 1 Then GoTo save_config_err
+            bChanged = True
         End With
 
         'pcf fixed
@@ -483,7 +485,7 @@ Partial Module modSettings
                 iComboBoxIndex = frmMain.cbConfSampFPV.SelectedIndex
 
                 If iComboBoxIndex = 0 Then
-                    If .Text <> .Tag.ToString Then
+                    If .Text <> .Tag.ToString OrElse iComboBoxIndex <> CInt(frmMain.cbConfSampFPV.Tag) Then
                         ' Val reads the leading number, so "12abc" becomes 12 and "abc" becomes 0.
                         ' The result is then bounded to 0..7000.
                         s = ReturnBoundedValue(Val(.Text), 0, 7000).ToString
