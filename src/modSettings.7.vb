@@ -111,7 +111,7 @@ Partial Module modSettings
                     ' The relay index lands at bit 14 and the divisor fills the bits below it. For
                     ' example, relay 1 with divisor 500 gives 16384 Or 500 = 16884.
                     temp_value <<= 14 'shift left 14 bits
-                    temp_value = temp_value Or return_value 'set divisor
+                    temp_value = temp_value Or Math.Min(return_value, 16383) 'set divisor
                     temp_string = temp_value.ToString
 
                     If Not IsRunningOk() Then Exit Sub
@@ -173,7 +173,7 @@ Partial Module modSettings
                     ' Same packing as the corrected divisor: the relay index goes at bit 14 and
                     ' the divisor fills the low bits.
                     temp_value <<= 14 'shift left 14 bits
-                    temp_value = temp_value Or return_value 'set divisor
+                    temp_value = temp_value Or Math.Min(return_value, 16383) 'set divisor
                     temp_string = temp_value.ToString
 
                     If Not IsRunningOk() Then Exit Sub
@@ -395,7 +395,7 @@ NextOption:
 
                 'set index on the combo box
                 With frmMain.cbConfDisplayExtentedTimeout
-                    .Tag = temp_value3
+                    .Tag = temp_value2
                     .SelectedIndex = temp_value2
                     .Enabled = True
                 End With
