@@ -219,8 +219,8 @@ Partial Module modSettings
                         tempStr = ex.Message
                     End Try
                     If tempStr <> "" Then AppMsgBox("Failed to save configuration data.  " & tempStr, vbCritical, "")
-                    ' The button is hidden even when the write failed and the error was shown.
-                    frmMain.btnSaveConnectionData.Visible = False
+                    ' The button is hidden only when the write succeeded.
+                    If tempStr = "" Then frmMain.btnSaveConnectionData.Visible = False
                 End If
             End If
         End If
