@@ -51,6 +51,7 @@ Public Class CLogger
             .re_datefilename = New System.Text.RegularExpressions.Regex("{(?<timestampformat>[^}]+)}")
             Dim m As System.Text.RegularExpressions.Match = .re_datefilename.Match(LogFileNameTemplate)
             .LogFileNameConfirmed = Not m.Success
+            If Not m.Success Then .LogFileName = LogFileNameTemplate
 
             .FormatTimeStamp = "yyyyMMdd HH:mm:ss.fff"
             .TextPrevTimeStamp = ""
@@ -173,6 +174,7 @@ Public Class CLogger
                         If Lines.Length > 0 Then
                             Dim TextPrefixDevice As String = ""
                             If .InstancePrefix <> "" Then TextPrefixDevice = .InstancePrefix & ":"
+                            Saved = False
                             For m = 1 To .MaxAttemptsSaveLog
                                 Try
                                     System.IO.File.AppendAllText(PathSaveMS, TextPrefixDevice & Join(Lines, ControlChars.NewLine & TextPrefixDevice) & ControlChars.NewLine)
@@ -253,9 +255,11 @@ Public Class CLogger
                         Return True
                     Catch ex As Exception
                         Call OutputConsoleMessage("Failed to delete old session log file: " & .PathLogSession & ControlChars.CrLf & ex.Message, True, True)
+                        Return False
                     End Try
                 End If
             End If
+            Return True
         End With
     End Function
 
