@@ -402,8 +402,9 @@ Partial Public Class frmAdvanced
 
     Private Sub btnFMBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFMBrowse.Click
         OpenFMFile.Multiselect = False
-        OpenFMFile.ShowDialog(Me)
-        Me.txtFMFile.Text = OpenFMFile.FileName
+        If OpenFMFile.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
+            Me.txtFMFile.Text = OpenFMFile.FileName
+        End If
     End Sub
 
     Private Sub btnFMInstall_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFMInstall.Click
