@@ -172,7 +172,7 @@ Partial Module modGlobal
                 ' Only a multi-alarm update asks for confirmation, with No as the default button.
                 ' A single alarm goes ahead because msgboxResult starts as Yes.
                 If frmMain.lvAlarms.SelectedItems.Count > 1 Then
-                    msgboxResult = AppMsgBox("Are you sure you want to apply *all* alarm types as indicated by check boxes to " & CStr(frmMain.lvAlarms.SelectedItems.Count) & " alarms?", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "Alarms")
+                    msgboxResult = AppMsgBox("Are you sure you want to apply *all* alarm types as indicated by check boxes to " & CStr(frmMain.lvAlarms.SelectedItems.Count) & " alarms?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "Alarms")
                 End If
 
                 If msgboxResult = MsgBoxResult.Yes Then

@@ -85,7 +85,7 @@ Partial Module modSettings
                         Else
                             'Could read the serial number of the device though existing data with this serial number
                             'present. Should NOT assign this serial number again. But may be allowed to anyway.
-                            changeSerial = AppMsgBox("Serial number: " & data & " is already in use by another device. Are you sure you want to apply the new serial number?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.DefaultButton2, "") = MsgBoxResult.Yes
+                            changeSerial = AppMsgBox("Serial number: " & data & " is already in use by another device. Are you sure you want to apply the new serial number?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "") = MsgBoxResult.Yes
                         End If
                     Else
                         changeSerial = True
