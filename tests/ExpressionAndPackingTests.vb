@@ -30,6 +30,9 @@ Public Class ExpressionAndPackingTests
         Assert.AreEqual("21", Evaluate("(2+a)*3", errorMessage))
         Assert.AreEqual("5", Evaluate("8-2-1", errorMessage))
         Assert.AreEqual("1", Evaluate("!(a-5)", errorMessage))
+        Assert.AreEqual("8", Evaluate("8-2+2", errorMessage))
+        Assert.AreEqual("11", Evaluate("1+2*3+4", errorMessage))
+        Assert.AreEqual("1", Evaluate("!!a", errorMessage))
         Assert.AreEqual("", errorMessage)
     End Sub
 

@@ -69,6 +69,12 @@ Public Class SchedulerTests
     End Sub
 
     <Test>
+    Public Sub MonthlyGroupOnADayThatItsMonthsLackHasNoDates()
+        Dim group As New CTextRecord({{"ID", "1"}, {"DATE", "01/01/2025"}, {"TIME", "08:00"}, {"RTYPE", "M"}, {"MTYPE", "D"}, {"MONTHS", "Apr,Jun,Sep,Nov"}, {"MDATES", "31"}})
+        Assert.IsEmpty(ReturnScheduleTimes(group, #1/1/2025#, #1/1/2026#))
+    End Sub
+
+    <Test>
     Public Sub DueTaskDownloadsFromTheMeterAndCompletes()
         Using meter As New StandInMeter("vds3000")
             Dim folder As String = NewDataFolder()

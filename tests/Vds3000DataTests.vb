@@ -148,9 +148,16 @@ Public Class Vds3000DataTests
             main.btnCalPrePressOk.PerformClick()
             Assert.AreEqual(1, main.lvCalPrePressResults.Items.Count)
             Assert.AreEqual(350.0, Calibration.Data.Calibration.PressureTest.DeviceReadings(0), 0.001)
+            ' A second point 50 kPa under the reading: the error over 300 kPa gauge, and over 300 kPa plus the meter's 101.325 kPa base
+            main.txtCalPrePressValue.Text = "300"
+            main.btnCalPrePressOk.PerformClick()
+            Assert.AreEqual(16.667, Calibration.Data.Calibration.PressureTest.ErrorValuesGauge(1), 0.01)
+            Assert.AreEqual(12.459, Calibration.Data.Calibration.PressureTest.ErrorValuesAbsolute(1), 0.01)
             NextPage(main, main.btnCalSkip, 4)
             NextPage(main, main.btnCalSkip, 5)
             NextPage(main, main.btnCalSkip, 6)
+            NextPage(main, main.btnCalNext, 7)
+            NextPage(main, main.btnCalBack, 6)
             NextPage(main, main.btnCalNext, 7)
             NextPage(main, main.btnCalSkip, 8)
 
