@@ -141,6 +141,25 @@ Public Class OfflineJobTests
     End Sub
 
     <Test>
+    Public Sub SiteFolderCleanerRelocatesAMisplacedDeviceFileWithItsData()
+        Dim folder As String = NewDataFolder()
+        Dim site As String = Path.Combine(folder, "Sites", "Client", "VIC", "SITE1")
+        ' The well-placed file comes first, so the misplaced one of the same serial number is chained behind it
+        WriteRecords(Path.Combine(site, "SNVC12345", "VC12345.dev"), "DEVTYPE:3000|SN:VC12345")
+        WriteRecords(Path.Combine(site, "SNVC99999", "VC12345.dev"), "DEVTYPE:3000|SN:VC12345|X:1")
+        File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(site, "SNVC99999", "Profile")).FullName, "VC12345 a.prf.csv"), "x")
+        Dim advanced As frmAdvanced = OpenAdvanced(folder)
+        advanced.Tabs.SelectedTab = advanced.TabPage7
+        advanced.txtPathSiteFolder.Text = Path.Combine(folder, "Sites")
+        advanced.txtPathSiteFolderWorkspace.Text = Path.Combine(folder, "Workspace")
+        advanced.chkSiteCleanDevicesMisplacedInactiveDetect.Checked = True
+        advanced.chkSiteCleanDevicesMisplacedRelocate.Checked = True
+        advanced.btnGoCleanSiteFolder.PerformClick()
+
+        Assert.IsTrue(File.Exists(Path.Combine(site, "SNVC12345", "Profile", "VC12345 a.prf.csv")))
+    End Sub
+
+    <Test>
     Public Sub SiteFileGeneratorWritesTheSiteFilesOfAList()
         Dim folder As String = NewDataFolder()
         Dim target As String = Path.Combine(folder, "Generated")

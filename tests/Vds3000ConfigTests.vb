@@ -170,6 +170,11 @@ Public Class Vds3000ConfigTests
             main.btnConfTransCoefUpdate.PerformClick()
             Assert.AreEqual("-20.5:0.062:0:0:0:0", DeviceFile("#036"))
             Assert.IsFalse(Messages.Any(Function(m) m.StartsWith("Failed") OrElse m.StartsWith("Error")), String.Join(" | ", Messages))
+            ' A blank coefficient is refused, not written
+            main.txtConfTransZ2.Text = ""
+            main.btnConfTransCoefUpdate.PerformClick()
+            Assert.AreEqual("-20.5:0.062:0:0:0:0", DeviceFile("#036"))
+            Assert.IsTrue(Messages.Any(Function(m) m.Contains("not in acceptable format")), String.Join(" | ", Messages))
         End Using
     End Sub
 
