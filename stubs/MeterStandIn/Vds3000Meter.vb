@@ -357,7 +357,7 @@ Public Class Vds3000Meter
     ''' <summary>
     ''' "pr dd/MM/yy": the records since that day, generated from the profile start and interval
     ''' up to the meter's clock; header and lines each end CR LF, then a blank line and the CRC of
-    ''' them (CVDS3000.3.vb GetProfileData).
+    ''' them (CVDS3000.DataDownload.vb GetProfileData).
     ''' </summary>
     Private Function Profile(arg As String) As String
         Dim since As Date
@@ -464,7 +464,7 @@ Public Class Vds3000Meter
 
 #End Region
 
-#Region "XModem receiver (checksum, block size and ACK as CVDS3000.7.vb XModemTransfer sends them)"
+#Region "XModem receiver (checksum, block size and ACK as CVDS3000.XModem.vb XModemTransfer sends them)"
 
     Private Function NumberedAck() As Boolean
         Dim revision As Integer
