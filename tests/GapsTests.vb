@@ -1,5 +1,5 @@
-' Issue 6: the names called in another form, the automatic-operation codes and the copy-protection
-' helpers; issue 3 item 6: the start-up check of the security file.
+' The names called in another form, the automatic-operation codes, the copy-protection helpers and
+' the start-up check of the security file.
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class GapsTests
     Inherits DialogWatchingFixture

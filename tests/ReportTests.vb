@@ -1,4 +1,4 @@
-' Issue 4: the profile report (interval combination and templates) and the command code table.
+' The profile report (interval combination and templates) and the command code table.
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class ReportTests
     Inherits DialogWatchingFixture

@@ -1,4 +1,4 @@
-' Issue 7: the program's resources and the forms' own resource files.
+' The program's resources and the forms' own resource files.
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class ResourceTests
     Inherits DialogWatchingFixture
