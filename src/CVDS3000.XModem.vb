@@ -212,9 +212,9 @@ Partial Public Class CVDS3000
 
     ' packet size is 128 unless software is version 2.45.0 and newer
     Public Function PACKET_SIZE() As Integer
-        ' The constant supplies 128 for older firmware. Revisions are compared as integers, so 245
+        ' Older firmware takes 128-byte blocks. Revisions are compared as integers, so 245
         ' or higher selects 76-byte blocks.
-        Return CType(IIf(Device.SoftwareRevision >= 245, 76, AlarmTypes_SendToRelay4On), Integer)
+        Return If(Device.SoftwareRevision >= 245, 76, 128)
     End Function
 
     ''' <summary>

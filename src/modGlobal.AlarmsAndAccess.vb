@@ -225,7 +225,7 @@ Partial Module modGlobal
                 Dim retVal As Integer
                 Dim alarmValue As String
                 Dim fileNoStr As String
-                Dim dateNum As Double
+                Dim triggerNum As Double
                 retVal = 0
                 With frmMain
                     alarmValue = .txtAlarmsValue.Text
@@ -281,17 +281,17 @@ Partial Module modGlobal
                         ' box is refreshed to show the value actually sent.
                         If alarmData.LowerLimit <> 0 Or alarmData.UpperLimit <> 0 Then
                             Try
-                                dateNum = CDbl(alarmValue)
+                                triggerNum = CDbl(alarmValue)
                             Catch ex As Exception
-                                dateNum = 0
+                                triggerNum = 0
                             End Try
-                            If CDbl(dateNum) < alarmData.LowerLimit Then
-                                dateNum = alarmData.LowerLimit
+                            If triggerNum < alarmData.LowerLimit Then
+                                triggerNum = alarmData.LowerLimit
                             End If
-                            If CDbl(dateNum) > alarmData.UpperLimit Then
-                                dateNum = alarmData.UpperLimit
+                            If triggerNum > alarmData.UpperLimit Then
+                                triggerNum = alarmData.UpperLimit
                             End If
-                            alarmValue = dateNum.ToString()
+                            alarmValue = triggerNum.ToString()
                             frmMain.txtAlarmsValue.Text = alarmValue
                         End If
                         fileNoStr = "#" & Format(alarmData.TriggerValueFileNo, "000")

@@ -417,17 +417,17 @@ Module modScheduler
         Return PeriodMatch.Success
     End Function
 
-    Public Function ReturnPnuemonicIndexes(ByVal PneumonicsText As String, _
-                                           ByVal PneumonicsToCheck() As String, _
+    Public Function ReturnMnemonicIndexes(ByVal MnemonicsText As String, _
+                                           ByVal MnemonicsToCheck() As String, _
                                            Optional ByVal Delimiter As String = ",") As Integer()
         Dim ReturnIndexes(-1) As Integer
         Dim CheckIndex As Integer
         ' The text is uppercased and wrapped in delimiters, so matching ignores case and the first
         ' and last items match like the rest.
-        PneumonicsText = String.Concat(Delimiter, PneumonicsText, Delimiter).ToUpper
-        For CheckIndex = 0 To PneumonicsToCheck.Length - 1
+        MnemonicsText = String.Concat(Delimiter, MnemonicsText, Delimiter).ToUpper
+        For CheckIndex = 0 To MnemonicsToCheck.Length - 1
             ' Only whole items match, so "1" is not found inside ",10,".
-            If InStr(PneumonicsText, "," & PneumonicsToCheck(CheckIndex) & ",") <> 0 Then
+            If InStr(MnemonicsText, "," & MnemonicsToCheck(CheckIndex) & ",") <> 0 Then
                 ' Indexes follow the order of the check list, not the input, so they come out
                 ' ascending and duplicate input items count once.
                 modGlobal.AppendInt(ReturnIndexes, CheckIndex)
@@ -439,22 +439,22 @@ Module modScheduler
                                            Optional ByVal Delimiter As String = ",") As Integer()
         ' Weekday codes are the three-letter SUN to SAT, giving indexes 0 to 6, the same numbering
         ' as DayOfWeek.
-        Return ReturnPnuemonicIndexes(Weekdays, {"SUN", "MON", "TUE", "WED", "THU", "FRI", "SAT"}, Delimiter)
+        Return ReturnMnemonicIndexes(Weekdays, {"SUN", "MON", "TUE", "WED", "THU", "FRI", "SAT"}, Delimiter)
     End Function
     Public Function ReturnMonthInYearIndexes(ByVal Months As String, _
                                            Optional ByVal Delimiter As String = ",") As Integer()
-        Return ReturnPnuemonicIndexes(Months, {"JAN", "FEB", "MAR", "APR", "MAY", "JUN", "JUL", "AUG", "SEP", "OCT", "NOV", "DEC"}, Delimiter)
+        Return ReturnMnemonicIndexes(Months, {"JAN", "FEB", "MAR", "APR", "MAY", "JUN", "JUL", "AUG", "SEP", "OCT", "NOV", "DEC"}, Delimiter)
     End Function
     Public Function ReturnWeekInMonthIndexes(ByVal WeeksInMonth As String, _
                                            Optional ByVal Delimeter As String = ",") As Integer()
         ' "1" to "4" map to indexes 0 to 3, and "L" maps to 4, the last week of the month.
-        Return ReturnPnuemonicIndexes(WeeksInMonth, Split(MAP_ITEMS_WEEKS_IN_MONTH, ","), ",")
+        Return ReturnMnemonicIndexes(WeeksInMonth, Split(MAP_ITEMS_WEEKS_IN_MONTH, ","), ",")
     End Function
     Public Function ReturnDayInMonthIndexes(ByVal DaysInMonth As String, _
                                            Optional ByVal Delimiter As String = ",") As Integer()
 
         ' "1" to "31" map to indexes 0 to 30, and "LAST" maps to 31.
-        Return ReturnPnuemonicIndexes(DaysInMonth, {"1", "2", "3", "4", "5", "6", "7", "8", "9", "10", "11", "12", "13", "14", "15", _
+        Return ReturnMnemonicIndexes(DaysInMonth, {"1", "2", "3", "4", "5", "6", "7", "8", "9", "10", "11", "12", "13", "14", "15", _
                                                     "16", "17", "18", "19", "20", "21", "22", "23", "24", "25", "26", "27", "28", "29", "30", _
                                                     "31", "LAST"}, Delimiter)
     End Function

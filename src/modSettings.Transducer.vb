@@ -310,8 +310,8 @@ AU_FORMAT_ERROR:
         Dim valIsDouble As Double
         Dim err, tI As Integer
         Dim somethingChanged As Boolean = False
-        Const tP As Double = -7000
-        Const tV As Double = 7000
+        Const ATM_PRESS_OFFSET_MIN As Double = -7000
+        Const ATM_PRESS_OFFSET_MAX As Double = 7000
 
         ' Save controls data to device and update tags if data saved
 
@@ -353,9 +353,9 @@ AU_FORMAT_ERROR:
                 End Try
 
                 ' Bound max values as limited by 16-bit (2-byte) value transmission, can use negative value up to half bit depth
-                If valIsDouble < tP Then valIsDouble = tP
+                If valIsDouble < ATM_PRESS_OFFSET_MIN Then valIsDouble = ATM_PRESS_OFFSET_MIN
                 ' For example, "9000" is written and shown as 7000.
-                If valIsDouble > tV Then valIsDouble = tV
+                If valIsDouble > ATM_PRESS_OFFSET_MAX Then valIsDouble = ATM_PRESS_OFFSET_MAX
 
                 v = valIsDouble.ToString
                 ' Reflect length bounded data in textbox
