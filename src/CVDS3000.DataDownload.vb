@@ -22,7 +22,7 @@ Partial Public Class CVDS3000
             Dim strOutput As String = ""
             result = DeviceFileRead(strOutput, "#003")
             If result < 1 Then
-                If result <> -408 And result <> -3 Then Return -3 'could not read device file
+                If result <> RETURN_CODE_FILE_NOT_FOUND And result <> RETURN_CODE_FILE_CRC_ERROR Then Return -3 'could not read device file
                 lines = {"", "", ""}
             Else
                 lines = Split(strOutput, INPUT_SEPARATOR)

@@ -2878,7 +2878,7 @@ CalcDone:
             pressure0 = .BasePressure
             offsetP = .AtmPressureOffset
         End With
-        ratioT = (273.15 + temperature0) / (273.15 + temperature)
+        ratioT = (DEG_C_TO_K + temperature0) / (DEG_C_TO_K + temperature)
         ratioP = (pressure + offsetP) / pressure0
         cf = fpv * fpv * ratioT * ratioP
         CalcCorrectionFactor = cf
@@ -2987,9 +2987,9 @@ CalcDone:
             ConvertTemperatureDegC = True
         ElseIf Units.EndsWith("K") Or Units.EndsWith("VIN") Then
             If ToFrom = EnumToFrom.tfFromUnits Then
-                ConvertedValue = (Value - 273.15)
+                ConvertedValue = (Value - DEG_C_TO_K)
             Else
-                ConvertedValue = (Value + 273.15)
+                ConvertedValue = (Value + DEG_C_TO_K)
             End If
             ConvertTemperatureDegC = True
         End If

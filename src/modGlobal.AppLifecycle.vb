@@ -422,7 +422,7 @@ Partial Module modGlobal
         If boolSaveSettings Then Call SaveSettingsToFile()
         boolSaveSettings = False
         'Save data
-        If Not (Environment.ExitCode = 1) Then Call SaveScheduleData()
+        If Not (Environment.ExitCode = EXIT_CODE_FAIL) Then Call SaveScheduleData()
         'Update/save console file
         If Not (LogConsole Is Nothing) Then If LogConsole.RequiresSaving Then LogConsole.SaveFile()
         'Exit watchdog

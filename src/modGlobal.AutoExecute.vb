@@ -104,7 +104,7 @@ Partial Module modGlobal
                     frmMain.DeviceSerialNumber = CommandSerialNumber
                 Else
                     'Exit
-                    AutoExitApplication(ErrorMessage, 1)
+                    AutoExitApplication(ErrorMessage, EXIT_CODE_FAIL)
                     OutputUsageToConsole()
                 End If
 
@@ -286,16 +286,16 @@ Partial Module modGlobal
 
             Case AutoOperationConstants.CONNECTION_FAILED
                 ' Connection failures exit with code 2, which the scheduler path reports as RETRY.
-                AutoExitApplication(IIf(Text = "", "Connection failed", Text), 2)
+                AutoExitApplication(IIf(Text = "", "Connection failed", Text), EXIT_CODE_RETRY)
 
             Case AutoOperationConstants.CONNECTION_DISCONNECTED
-                AutoExitApplication(IIf(Text = "", "Connection disconnected", Text), 2)
+                AutoExitApplication(IIf(Text = "", "Connection disconnected", Text), EXIT_CODE_RETRY)
 
             Case AutoOperationConstants.CONNECTION_CANCELLED
-                AutoExitApplication(IIf(Text = "", "Connection cancelled", Text), 2)
+                AutoExitApplication(IIf(Text = "", "Connection cancelled", Text), EXIT_CODE_RETRY)
 
             Case AutoOperationConstants.CONNECTION_TIMED_OUT
-                AutoExitApplication(IIf(Text = "", "Connection timed out", Text), 2)
+                AutoExitApplication(IIf(Text = "", "Connection timed out", Text), EXIT_CODE_RETRY)
 
             Case AutoOperationConstants.CONNECTION_DISCONNECT
                 frmMain.tabDevice.SelectTab("pageConnection")
@@ -412,28 +412,28 @@ Partial Module modGlobal
                 End If
 
             Case AutoOperationConstants.DOWNLOAD_REQUIRES_PASSWORD
-                AutoExitApplication("Password required to download data. None provided.", 1)
+                AutoExitApplication("Password required to download data. None provided.", EXIT_CODE_FAIL)
 
             Case AutoOperationConstants.FAILED_TO_AUTHENTICATE
-                AutoExitApplication("Authentication failed (" & Text & " attempts)", 2)
+                AutoExitApplication("Authentication failed (" & Text & " attempts)", EXIT_CODE_RETRY)
 
             Case AutoOperationConstants.PASSWORD_INVALID
-                AutoExitApplication("Password invalid", 1)
+                AutoExitApplication("Password invalid", EXIT_CODE_FAIL)
 
             Case AutoOperationConstants.TIME_SYNC_FAILED
-                AutoExitApplication("Time sync failed.", 2)
+                AutoExitApplication("Time sync failed.", EXIT_CODE_RETRY)
 
             Case AutoOperationConstants.DOWNLOAD_ACCESS_DENIED
-                AutoExitApplication("Access denied for downloading " & CommandExposedData, 1)
+                AutoExitApplication("Access denied for downloading " & CommandExposedData, EXIT_CODE_FAIL)
 
             Case AutoOperationConstants.DOWNLOAD_RESTRICTED_PRIVILEGES
-                AutoExitApplication("Cannot download data due to restricted access priviledges", 1)
+                AutoExitApplication("Cannot download data due to restricted access priviledges", EXIT_CODE_FAIL)
 
             Case AutoOperationConstants.DOWNLOAD_FAILED
-                AutoExitApplication(JoinText("Failed to download " & CommandExposedData, Text, ". "), 2)
+                AutoExitApplication(JoinText("Failed to download " & CommandExposedData, Text, ". "), EXIT_CODE_RETRY)
 
             Case AutoOperationConstants.CONNECTION_ABORTED_BY_WATCHDOG
-                AutoExitApplication("Connection aborted by watchdog timer (inactive for " & Text & " sec)", 2)
+                AutoExitApplication("Connection aborted by watchdog timer (inactive for " & Text & " sec)", EXIT_CODE_RETRY)
 
             Case AutoOperationConstants.APPLICATION_EXIT
                 ' Command-line mode ends by closing the main form. Scheduler mode records a status
@@ -445,9 +445,9 @@ Partial Module modGlobal
                     ' Exit code 0 is reported as COMPLETED and 2 as RETRY. Any other code,
                     ' including 1 from missing or invalid credentials and access denials, is
                     ' reported as FAIL.
-                    If Environment.ExitCode = 0 Then
+                    If Environment.ExitCode = EXIT_CODE_SUCCESS Then
                         SchedulerStatus = "COMPLETED"
-                    ElseIf Environment.ExitCode = 2 Then
+                    ElseIf Environment.ExitCode = EXIT_CODE_RETRY Then
                         SchedulerStatus = "RETRY"
                     Else
                         SchedulerStatus = "FAIL"

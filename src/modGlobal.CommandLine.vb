@@ -324,7 +324,7 @@ Partial Module modGlobal
             ' A failure ends a command-line run at once, unless the operation has queued its own exit.
             If Not AutoExecuteOperation(Operation, "", ErrorMessage) And ModeAutomaticOperation = EnumAutoOperationModeConstants.AutoCommandLine _
                 And Not AutomaticOperationsSchedule.Any(Function(Entry) Entry.Operation = AutoOperationConstants.APPLICATION_EXIT) Then
-                AutoExitApplication(ErrorMessage, 1)
+                AutoExitApplication(ErrorMessage, EXIT_CODE_FAIL)
             End If
 
         Else 'no more scheduled activities to process

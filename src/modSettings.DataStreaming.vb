@@ -327,12 +327,12 @@ SaveFailed:
                         If GetWakeupScheduleTotalSeconds(nudControls(Index), cbControls(Index), Seconds) Then
                             ' Valid intervals are 0, or 120 to 86400 seconds (2 minutes to 1 day).
                             ' A control whose seconds cannot be worked out is not checked.
-                            If Seconds > 0 And Seconds < 120 Then
+                            If Seconds > 0 And Seconds < MIN_TOTAL_SECONDS_DATA_STREAMING_INTERVAL Then
                                 ErrorText = "Interval cannot be less than " & CStr(2.0) & " minutes"
                                 nudControls(Index).Focus()
                                 Exit For
                             End If
-                            If Seconds > 86400 Then
+                            If Seconds > MAX_TOTAL_SECONDS_DATA_STREAMING_INTERVAL Then
                                 ErrorText = "Interval cannot be greater than 1 day"
                                 nudControls(Index).Focus()
                                 Exit For
@@ -427,7 +427,7 @@ SaveFailed:
                 If Lines.Length = 6 Then
                     For LineNo = 1 To 5 Step 2
                         If GetWakeupScheduleTotalSeconds(CInt(Val(Lines(LineNo))), Seconds) Then
-                            If Seconds > 0 And Seconds < 120 Then AppendText(UnsafeProfilerDescriptions, Descriptions((LineNo - 1) \ 2), True)
+                            If Seconds > 0 And Seconds < MIN_TOTAL_SECONDS_PROFILER_DATA_STREAMING Then AppendText(UnsafeProfilerDescriptions, Descriptions((LineNo - 1) \ 2), True)
                         End If
                     Next
                     ' True only when no interval lies strictly between 0 and 120 seconds, so 0
