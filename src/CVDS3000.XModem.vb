@@ -103,11 +103,11 @@ Partial Public Class CVDS3000
 
             ' The command is sent only when the current state differs from the requested one.
             ' Setting the state it already has sends nothing.
-            If CBool(boolModemOn Xor NewState) = True Then
+            If boolModemOn Xor NewState Then
                 For intLoopAuthentication = 1 To MaxAttempts
                     ' The not-responding dialog is suppressed only around this one command.
                     SuppressNotRespondingDialog = True
-                    strResponse = SendCommand(CType(IIf(NewState = True, "ms1", "ms0"), String), False, False, True, False, False, False, vbCr, "", 0.0F, False)
+                    strResponse = SendCommand(If(NewState, "ms1", "ms0"), False, False, True, False, False, False, vbCr, "", 0.0F, False)
                     SuppressNotRespondingDialog = False
                     If strResponse = "" Then Continue For           'Command is already being processed or all critical errors prevent processing.
                     If strResponse.Contains("SUCCESS:") = False Then
@@ -512,7 +512,7 @@ retryack:
 
                                             '#############################################################
                                             RegisterTextProvider(Me.StatusTextProviders, "{%}", Function() ReturnTextPercentageTime(0.0F, False), "CRC")
-                                            ReturnTextPercentageTime(CType(PacketsTotal, Integer) / ReturnSpeedCheckCRC(), True)
+                                            ReturnTextPercentageTime(PacketsTotal / ReturnSpeedCheckCRC(), True)
                                             '#############################################################
 
                                             If DeviceGetFileCRC16(filename, ClientCustomCRC, True) = 1 Then
@@ -767,7 +767,7 @@ Abort:  'Loop ends here
 
                 ' The year is taken as two digits past 2000. Non-numeric or out-of-range parts are
                 ' caught, and the default Date is returned.
-                Return New Date(CType(year + 2000, Integer), month, day, hour, minute, second)
+                Return New Date(year + 2000, month, day, hour, minute, second)
             Catch
             End Try
         End If

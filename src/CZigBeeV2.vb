@@ -151,8 +151,7 @@ Public Class CZigBeeV2
     Public Function Open() As Integer Implements IZigBee.Open
         ' An open instance is closed first, so Open also works as a restart.
         If Me.LocalIsRunning Then Me.Close()
-        Dim result As Integer = Initialize()
-        Return result
+        Return Initialize()
     End Function
 
     Private Sub ListeningThread()

@@ -876,7 +876,6 @@ Partial Module modGlobal
     End Function
 
     Public Function ReturnTransitionColor(ByVal StartColor As Color, ByVal EndColor As Color, ByVal Progress As Double) As Color
-        Dim NewColor As System.Drawing.Color
         Dim R As Integer
         Dim G As Integer
         Dim B As Integer
@@ -885,8 +884,7 @@ Partial Module modGlobal
         R = StartColor.R + CInt((CSng(EndColor.R) - CSng(StartColor.R)) * Progress)
         G = StartColor.G + CInt((CSng(EndColor.G) - CSng(StartColor.G)) * Progress)
         B = StartColor.B + CInt((CSng(EndColor.B) - CSng(StartColor.B)) * Progress)
-        NewColor = Color.FromArgb(R, G, B)
-        Return NewColor
+        Return Color.FromArgb(R, G, B)
     End Function
 
     Private Sub ApplyColorToControlObject(ByVal ControlObject As Object, ByVal NewColor As System.Drawing.Color)

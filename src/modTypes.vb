@@ -336,9 +336,7 @@ Public Class CTextValueProvider
     Public Function GetPopulationData(ByRef ReturnedText As String, Optional ByRef ReturnedPersistUpdate As Boolean = False, Optional ByRef ReturnedColor As System.Drawing.Color = Nothing) As Boolean
         With GlobalData
             If (.SourceObject IsNot Nothing) And (.TextValueIndex > -1) Then
-                Dim Result As Boolean = .SourceObject.GetTextForTextValueProvider(.TextValueIndex, ReturnedText, ReturnedPersistUpdate, ReturnedColor)
-
-                Return Result
+                Return .SourceObject.GetTextForTextValueProvider(.TextValueIndex, ReturnedText, ReturnedPersistUpdate, ReturnedColor)
             End If
         End With
     End Function
