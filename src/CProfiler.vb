@@ -243,17 +243,12 @@ Public Class CProfiler
         Dim minInterval As Double
         Dim maxInterval As Double
         Dim avgInterval As Double
-        Dim Cols() As String = {"?", "?", "?", "???"}
+        Dim Cols() As String
         Const DEFAULT_TEXT_COL_SPACING As Char = " "
         Const DEFAULT_MAX_CHARS_NUMBER As Integer = 6
 
+        If description = "" And isValidProfilePointID(id) Then description = profilePointDefinitions(id).description
         If CalcIntervalStats(id, minInterval, maxInterval, avgInterval, ProportionAvg) Then
-            If description = "" Then
-                With profilePointDefinitions(id)
-                    description = .description
-                End With
-            End If
-
             minInterval *= TimeScaler
             maxInterval *= TimeScaler
             avgInterval *= TimeScaler
@@ -264,7 +259,6 @@ Public Class CProfiler
                         Format$(maxInterval, TimeFormat),
                         description}
         Else
-            If description = "" And isValidProfilePointID(id) Then description = profilePointDefinitions(id).description
             Cols = {"?", "?", "?", "???", description}
         End If
 
