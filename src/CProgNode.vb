@@ -99,14 +99,13 @@ Public Class CProgNode
 
         ' Update message progress (if there is a template) ...
         _Message = Replace(_MessageTemplate, "%", Format(_Progress * 100, "0") & "%")
-        ' The label and bar refresh only when the message text changes. A template without "%"
-        ' therefore never moves the bar after its first display.
+        ' The label is refreshed only when the message text changes, the bar on every call.
         If _Message <> _PrevMessage Then
 
             If _lbMessage IsNot Nothing Then _lbMessage.Text = _Message
-            If _pbProgressBar IsNot Nothing Then _pbProgressBar.Value = ReturnBoundedValue(_Progress, 0, 1) * 100
             _PrevMessage = _Message
         End If
+        If _pbProgressBar IsNot Nothing Then _pbProgressBar.Value = ReturnBoundedValue(_Progress, 0, 1) * 100
 
         If _btnCancel IsNot Nothing Then
             ' Tag is read as a Boolean; Nothing gives False, so the cancel handler must set Tag to
