@@ -26,6 +26,8 @@ Public Class CTaskScheduler
             Index = ReturnTaskIndex(ID, , AllowDuplicateIDs)
 
             With .Tasks(Index)
+                ' A finished job registered again no longer counts as finished.
+                If .Completed Then Globaldata.NumberOfCompletedTasks -= 1
                 .AuxData = AuxData
                 ' In VB an empty string also equals Nothing here, so "" takes the priority group
                 ' current at registration.
@@ -103,9 +105,10 @@ Public Class CTaskScheduler
                 .Started = True
                 Globaldata.IndexRunningTask = IndexNext
                 ' A handler that sets Completed finishes the job at once; if it leaves it False,
-                ' the job stays running until TaskCompleted is called with its ID.
+                ' the job stays running until TaskCompleted is called with its ID (which, called
+                ' from the handler, has already counted it).
                 RaiseEvent StartTask(.ID, .AuxData, .Completed)
-                If .Completed Then
+                If .Completed And Globaldata.IndexRunningTask = IndexNext Then
                     Globaldata.IndexRunningTask = -1
                     GlobalData.NumberOfCompletedTasks += 1
                     Me.FlushCompletedTasks()
