@@ -451,8 +451,8 @@ Partial Public Class frmAdvanced
         If e.KeyCode = Keys.Enter Then
 
             On Error Resume Next
-            Me.txtFileData.Enabled = False
             If Not IsRunningOk() Then Exit Sub
+            Me.txtFileData.Enabled = False
             Dim filename As String = Me.lvFiles.SelectedItems(0).Text
             Dim filedata As String = Me.lvFiles.SelectedItems(0).SubItems(1).Text
             ' This reverses the list encoding. Any literal "\r" or "\n" text already in the file
