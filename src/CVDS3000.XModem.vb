@@ -52,7 +52,7 @@ Partial Public Class CVDS3000
     ''' the whole loop with a fresh attempt count. ReturnedModemIsOn is written only on a SUCCESS
     ''' reply.
     ''' </summary>
-    Public Function GetModemOnState(ByRef ReturnedModemIsOn As Boolean, Optional ByVal ErrorMessage As String = "", Optional ByVal AutoReAuthenticate As Boolean = False, Optional ByVal MaxAttempts As Integer = 3) As Boolean
+    Public Function GetModemOnState(ByRef ReturnedModemIsOn As Boolean, Optional ByRef ErrorMessage As String = "", Optional ByVal AutoReAuthenticate As Boolean = False, Optional ByVal MaxAttempts As Integer = 3) As Boolean
         Dim strResponse As String
         Dim boolRestartLoop As Boolean = True
         Dim intLoopAuthentication As Integer = 0
@@ -475,11 +475,18 @@ retryack:
                                 tmpresult = objCommStream.Receive(False, vbCrLf & ">", 20, 20, False)
 
                                 ' Empty replies are retried up to 10 times. After that, Continue
-                                ' While rebuilds the CAN or EOT and sends it again. A user cancel
-                                ' skips these retries.
+                                ' While rebuilds the CAN or EOT and sends it again on each empty
+                                ' reply, until PktRetryMax sends give -10. A user cancel skips
+                                ' these retries.
                                 If tmpresult.Length = 0 And boolRequestCancelXModemTransfer = False Then
                                     ServerTimeOutRetrys += 1
-                                    If ServerTimeOutRetrys > 10 Then Continue While
+                                    If ServerTimeOutRetrys > 10 Then
+                                        If PacketRetry > PktRetryMax Then
+                                            intLastCode = -10
+                                            Exit Do
+                                        End If
+                                        Continue While
+                                    End If
                                     GoTo retryack
                                 End If
 
@@ -540,10 +547,16 @@ retryack:
 
                             'Error handling 1:
                             'XMODEM timeout error returns empty string.
-                            'Ignore this empty response and retry the xmodem block.
+                            'Ignore this empty response and retry the xmodem block, until PktRetryMax sends give -10.
                             If strResponse.Length = 0 Then
                                 ServerTimeOutRetrys += 1
-                                If ServerTimeOutRetrys > 10 Then Continue While
+                                If ServerTimeOutRetrys > 10 Then
+                                    If PacketRetry > PktRetryMax Then
+                                        intLastCode = -10
+                                        Exit Do
+                                    End If
+                                    Continue While
+                                End If
                                 GoTo retryack
 
                             ElseIf strResponse.Length = 2 Then
