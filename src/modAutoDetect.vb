@@ -247,13 +247,14 @@ Module modAutoDetect
         AppendText(AllPortNames, UCase(PortName), False)
       Next PortName
 
-      ' Waits up to 10 s for threads from an earlier round. On timeout it returns a single empty
-      ' name instead of a port list.
+      ' Waits up to 10 s for threads from an earlier round. On timeout it ends this detection
+      ' with no ports found.
       While Shared_ThreadCount > 0
         'Another detection is already being completed: do not start a new detection until complete
         If TimeoutExpired(Waited, 10) Then
           AppMsgBox("Previous detection of zigbee ports timed out!", MsgBoxStyle.Critical, "")
-          Return New String() {""}
+          _IsDetecting = False
+          Return New String() {}
         End If
         Thread.Sleep(100)
       End While
