@@ -584,7 +584,9 @@ Partial Module modSettings
 
 
 SetFailure:
-        ' The same message covers a failed write and a failed commit.
+        ' The same message covers a failed write and a failed commit. The writes held before a
+        ' failed write are committed.
+        VDSDevice.DeviceFileCommitCacheIfRequested(True)
         MsgBox("Could not update messages successfully. Please check the connection and try again.", MsgBoxStyle.Critical)
 
     End Sub

@@ -558,11 +558,12 @@ GetInput_6:
                     ' TrimEnd prevents a doubled backslash.
                     File.Move(Config.DeviceFile, Config.RootPath.TrimEnd("\"c) & "\" & VDSDevice.Device.SerialNo & ".dev")
                     ' If File.Move throws, for example because the target file already exists,
-                    ' neither the stored serial nor the device directory is updated.
+                    ' neither the stored serial nor the device directory is updated, and the
+                    ' result list says so.
                     VDSSettings.Device.SerialNo = VDSDevice.Device.SerialNo
                     SetupDeviceDirectory(False, False, True, False)
                 Catch ex As Exception
-
+                    AppendText(reloadInstructions, "Failed to update the device file for the new serial number: " & ex.Message, True)
                 End Try
                 requireSysReload = True
             End If
@@ -581,8 +582,11 @@ GetInput_6:
         End If
 
         Exit Sub
-' Every failed write jumps here. This method does not commit the writes held before the failure.
+' Every failed write jumps here. The writes held before the failure are committed, as their Tags
+' have moved on.
 ReportError:
+        VDSDevice.DeviceFileCommitCacheIfRequested(True)
+        ProgressScrollOff("")
         MsgBox("Failed to update general configuration data! Please make sure the device is connected and then try again.", MsgBoxStyle.Critical)
     End Sub
 End Module

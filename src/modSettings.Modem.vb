@@ -482,7 +482,8 @@ Partial Module modSettings
         'handle error in committing data
 CommitCal_Error:
         ' Reached after a failed write or a failed commit. Every field after the failing one was
-        ' left unwritten.
+        ' left unwritten, and the writes held before a failed write are committed.
+        VDSDevice.DeviceFileCommitCacheIfRequested(True)
         MsgBox("Failed to update modem configuration data! Please make sure the device is connected and then try again.", MsgBoxStyle.Critical)
         Exit Sub
 

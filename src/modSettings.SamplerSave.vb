@@ -575,9 +575,10 @@ commit_file:
 
         Exit Sub
 
-' This path skips the commit and the sampler reload. Values already written before the failure
-' keep their updated Tags.
+' This path skips the sampler reload. Values already written before the failure keep their
+' updated Tags and are committed.
 save_config_err:
+        VDSDevice.DeviceFileCommitCacheIfRequested(True)
 
         MsgBox("Failed to update sampler configuration data! Please make sure the device is connected and then try again.", MsgBoxStyle.Critical)
         Exit Sub
