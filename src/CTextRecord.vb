@@ -593,7 +593,7 @@ Public Class CTextRecord
         Return ReturnValue
     End Function
 
-    Public Shared Function LookUpSetValue(ByVal ReferenceTextRecord As CTextRecord, ByVal QueryFieldName As String, ByVal QueryFieldValue As String, ByVal FieldNameToSet As String, Optional ByVal NewValue As String = "", Optional ByVal DefaultNewValue As String = "", Optional ByVal CompareMethod As CompareMethod = CompareMethod.Binary, Optional ByVal CreateIfNotExists As Boolean = False, Optional ByVal FoundTextRecord As CTextRecord = Nothing) As Boolean
+    Public Shared Function LookUpSetValue(ByRef ReferenceTextRecord As CTextRecord, ByVal QueryFieldName As String, ByVal QueryFieldValue As String, ByVal FieldNameToSet As String, Optional ByVal NewValue As String = "", Optional ByVal DefaultNewValue As String = "", Optional ByVal CompareMethod As CompareMethod = CompareMethod.Binary, Optional ByVal CreateIfNotExists As Boolean = False, Optional ByRef FoundTextRecord As CTextRecord = Nothing) As Boolean
         FoundTextRecord = Find(ReferenceTextRecord, QueryFieldName, QueryFieldValue, , CreateIfNotExists, CompareMethod)
         If FoundTextRecord IsNot Nothing Then
             FoundTextRecord.SetValue(FieldNameToSet, NewValue, DefaultNewValue)
