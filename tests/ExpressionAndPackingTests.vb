@@ -1,4 +1,5 @@
-' Rules that the navigation tree's property rules (CExpression) and the 846 packets (CPacketPacker) rest on.
+' Rules that the navigation tree's property rules (CExpression), the 846 packets (CPacketPacker) and
+' the 846 configuration reads (CTaskScheduler) rest on.
 <TestFixture>
 Public Class ExpressionAndPackingTests
 
@@ -42,6 +43,32 @@ Public Class ExpressionAndPackingTests
         Dim result As String = ""
         Assert.IsFalse(CExpression.parseExpression("b+1").calculate(result, errorMessage, AddressOf EvalSymbol, AddressOf EvalExpression))
         Assert.AreEqual("unknown symbol b", errorMessage)
+    End Sub
+
+    Private WithEvents Tasks As CTaskScheduler
+    Private Started As New List(Of String)
+
+    Private Sub Tasks_StartTask(ByVal ID As Object, ByVal AuxData As Object, ByRef Completed As Boolean) Handles Tasks.StartTask
+        Started.Add(CStr(ID))
+        If CStr(AuxData) = "finish" Then Tasks.TaskCompleted(ID) Else Completed = True
+    End Sub
+
+    <Test>
+    Public Sub TaskSchedulerRunsEveryRegisteredJobOnce()
+        Dim a As String = "a", b As String = "b", c As String = "c"
+        Tasks = New CTaskScheduler
+        ' A job that reports its own end counts once
+        Tasks.RegisterTask(a, "finish")
+        Tasks.RegisterTask(b)
+        Tasks.ExecuteNextTask()
+        Assert.IsTrue(Tasks.TaskReadyToExecute)
+        ' A finished job registered again runs again before the list is emptied
+        Tasks.RegisterTask(a, , , False)
+        Tasks.RegisterTask(c)
+        Tasks.ExecuteNextTask()
+        Tasks.ExecuteNextTask()
+        Tasks.ExecuteNextTask()
+        Assert.AreEqual({"a", "a", "b", "c"}, Started.ToArray())
     End Sub
 
     <Test>

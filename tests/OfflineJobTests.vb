@@ -160,6 +160,22 @@ Public Class OfflineJobTests
     End Sub
 
     <Test>
+    Public Sub ProgressBarFollowsProgressUnderAMessageWithoutPercent()
+        Dim bar As New ProgressBar
+        Dim progress As New CProgNode(New Label, bar, New Button)
+        progress.Update(0, "Collecting list of all subfolders in site folder: {0}")
+        progress.Update(0.5, "")
+        Assert.AreEqual(50, bar.Value)
+    End Sub
+
+    <Test>
+    Public Sub FileDataBoxStaysEditableAfterEnterWithNoDevice()
+        Dim advanced As frmAdvanced = OpenAdvanced(NewDataFolder())
+        GetType(Control).GetMethod("OnKeyUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(advanced.txtFileData, {New KeyEventArgs(Keys.Enter)})
+        Assert.IsTrue(advanced.txtFileData.Enabled)
+    End Sub
+
+    <Test>
     Public Sub SiteFileGeneratorWritesTheSiteFilesOfAList()
         Dim folder As String = NewDataFolder()
         Dim target As String = Path.Combine(folder, "Generated")

@@ -125,6 +125,19 @@ Public Class Vds3000ConfigTests
     End Sub
 
     <Test>
+    Public Sub ARefusedWriteEndsTheGeneralSaveWithoutHoldingBackLaterWrites()
+        Using meter As New StandInMeter("vds3000")
+            ' This user may read files but not write them
+            Dim main As frmMain = Connect(meter, "read")
+            ShowPage(main, "config.general")
+            main.numConfGenStartingHr.Value = 9
+            main.btnConfGenUpdate.PerformClick()
+            Assert.IsTrue(Messages.Any(Function(m) m.StartsWith("Failed to update general configuration data!")), String.Join(" | ", Messages))
+            Assert.IsFalse(VDSDevice.SuppressFileCommit)
+        End Using
+    End Sub
+
+    <Test>
     Public Sub ModemAndMessagesPagesAreReadEditedAndWrittenBack()
         Using meter As New StandInMeter("vds3000")
             Dim main As frmMain = Connect(meter, "admin")
