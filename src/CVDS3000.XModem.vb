@@ -375,6 +375,12 @@ Partial Public Class CVDS3000
                     While True
                         'Stop transmitting packets if the user has requested we stop.
                         PacketRetry += 1
+                        ' Each resend after a timeout comes back here, so a device that stays silent
+                        ' ends the upload with -10 once PktRetryMax is passed. A cancel still sends CAN.
+                        If PacketRetry > PktRetryMax And boolRequestCancelXModemTransfer = False Then
+                            intLastCode = -10
+                            Exit While
+                        End If
                         'NOTE: When this routine is called, the user wants the actual address of the
                         'filedata() variable, NOT what the variable the user passed in (which is a copy)
                         'offset indicates the position in filedata() we sent last.
@@ -475,18 +481,11 @@ retryack:
                                 tmpresult = objCommStream.Receive(False, vbCrLf & ">", 20, 20, False)
 
                                 ' Empty replies are retried up to 10 times. After that, Continue
-                                ' While rebuilds the CAN or EOT and sends it again on each empty
-                                ' reply, until PktRetryMax sends give -10. A user cancel skips
-                                ' these retries.
+                                ' While rebuilds the CAN or EOT and sends it again. A user cancel
+                                ' skips these retries.
                                 If tmpresult.Length = 0 And boolRequestCancelXModemTransfer = False Then
                                     ServerTimeOutRetrys += 1
-                                    If ServerTimeOutRetrys > 10 Then
-                                        If PacketRetry > PktRetryMax Then
-                                            intLastCode = -10
-                                            Exit Do
-                                        End If
-                                        Continue While
-                                    End If
+                                    If ServerTimeOutRetrys > 10 Then Continue While
                                     GoTo retryack
                                 End If
 
@@ -547,16 +546,10 @@ retryack:
 
                             'Error handling 1:
                             'XMODEM timeout error returns empty string.
-                            'Ignore this empty response and retry the xmodem block, until PktRetryMax sends give -10.
+                            'Ignore this empty response and retry the xmodem block.
                             If strResponse.Length = 0 Then
                                 ServerTimeOutRetrys += 1
-                                If ServerTimeOutRetrys > 10 Then
-                                    If PacketRetry > PktRetryMax Then
-                                        intLastCode = -10
-                                        Exit Do
-                                    End If
-                                    Continue While
-                                End If
+                                If ServerTimeOutRetrys > 10 Then Continue While
                                 GoTo retryack
 
                             ElseIf strResponse.Length = 2 Then
